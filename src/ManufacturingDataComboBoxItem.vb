@@ -1,0 +1,30 @@
+Namespace SyroTec
+    Public Class ManufacturingDataComboBoxItem
+
+        ' this class is used to combine FullFileName (which is hidden) and Description (which is displayed)
+
+        Private langKey As String
+        Private filename As String
+
+        ''' <summary>
+        ''' The text argument is the file name and the tag argument is the language key.
+        ''' </summary>
+        Public Sub New(ByVal text As String, ByVal tag As Object)
+            Me.filename = text
+            Me.langKey = tag
+        End Sub
+
+        ' this method is overridden to display the text in the combo box
+        Public Overrides Function ToString() As String
+            ' The displayed text is looked up anew on every call, so it follows the current
+            ' language.
+            Dim localizedText As String = Allgemeines.lang.getText(langKey)
+            Return localizedText
+        End Function
+
+        Public Function GetFileName() As String
+            Return filename
+        End Function
+
+    End Class
+End Namespace
