@@ -106,6 +106,7 @@ Module Allgemeines
 
     ' set Tbk version
     Public tbkVersion As Boolean
+    Public misatroVersion As Boolean
     Public startEAssistantWithURL As Boolean
 
     ' TBK_path
@@ -193,6 +194,13 @@ Module Allgemeines
         Dim CSV As String = My.Application.Info.DirectoryPath & "\" & LANGFile
         lang.Init(CSV, langtype)
     End Function
+
+    ''' <summary>
+    ''' Releases a COM object of the host; any other object is left to the garbage collector.
+    ''' </summary>
+    Public Sub ReleaseComObject(ByVal o As Object)
+        If Marshal.IsComObject(o) Then Marshal.ReleaseComObject(o)
+    End Sub
 
     Public Function Pi() As Double
         ' atan(1) is pi/4, so this yields pi.
@@ -431,10 +439,10 @@ L0:
         Dim z As Object
         Dim aktZeit As Double
         z = Nothing
-        aktZeit = Timer
+        aktZeit = DateAndTime.Timer
         ' Pausenlänge is in seconds. DoEvents keeps the add-in's message loop running while
         ' waiting.
-        Do While Timer < aktZeit + Pausenlänge
+        Do While DateAndTime.Timer < aktZeit + Pausenlänge
             System.Windows.Forms.Application.DoEvents()
         Loop
         Pause = z

@@ -140,21 +140,21 @@ Friend Class ClBevelgear
     ''' </summary>
     Public Function SetData(ByRef objCalcXML As System.Xml.XmlDocument, ByRef gearnr As Int16) As Boolean
         Try
-            Dim knotenBevelGearList As Xml.XmlNodeList
-            Dim punkteKopfabrundungLeftNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punkteProtuberanzgeradeLeftNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punkteHauptschneideLeftNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punkteKopfabrundungRightNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punkteProtuberanzgeradeRightNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punkteHauptschneideRightNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punktePatchNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim punkteTipPatchNodeList(ClBevelgear.ANZAHLPROFILE - 1) As Xml.XmlNodeList
-            Dim childNodes As Xml.XmlNodeList
-            Dim grandchildNodes As Xml.XmlNodeList
-            Dim punkteNodeList As Xml.XmlNodeList
-            Dim innerNodeList As Xml.XmlNodeList
-            Dim objUserDefDoc As Xml.XmlDocument
-            Dim DeepNodeList As Xml.XmlNode = Nothing
+            Dim knotenBevelGearList As System.Xml.XmlNodeList
+            Dim punkteKopfabrundungLeftNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punkteProtuberanzgeradeLeftNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punkteHauptschneideLeftNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punkteKopfabrundungRightNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punkteProtuberanzgeradeRightNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punkteHauptschneideRightNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punktePatchNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim punkteTipPatchNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
+            Dim childNodes As System.Xml.XmlNodeList
+            Dim grandchildNodes As System.Xml.XmlNodeList
+            Dim punkteNodeList As System.Xml.XmlNodeList
+            Dim innerNodeList As System.Xml.XmlNodeList
+            Dim objUserDefDoc As System.Xml.XmlDocument
+            Dim DeepNodeList As System.Xml.XmlNode = Nothing
             Dim steuerungszeichen0 As Integer
             Dim steuerungszeichen1 As Integer
 
@@ -472,7 +472,7 @@ Friend Class ClBevelgear
                     ' The ToothShape element needs at least ANZAHLPROFILE child nodes, one per
                     ' profile in order. With fewer, Item(i) is Nothing and the call fails.
                     For i = 0 To ClBevelgear.ANZAHLPROFILE - 1
-                        objUserDefDoc = New Xml.XmlDocument
+                        objUserDefDoc = New System.Xml.XmlDocument
 
                         ' XmlDocument.Load with a string reads from a file path or URL. Each
                         ' child's text must therefore name a location, not hold inline XML. An
@@ -564,7 +564,7 @@ Friend Class ClBevelgear
     ''' one replaces 1. An empty list, or one with no "point" children, gives Nothing. A Nothing
     ''' list throws on Count.
     ''' </summary>
-    Private Function CreatePoint3DArray(ByRef punkteNodeList As Xml.XmlNodeList) As Point3D()
+    Private Function CreatePoint3DArray(ByRef punkteNodeList As System.Xml.XmlNodeList) As Point3D()
         Dim returnArray() As Point3D = Nothing
         Dim testPointListe As Point3D
         Dim letzterPunkt As Point3D = Nothing

@@ -296,85 +296,85 @@ Partial Module SW
         ' Each COM reference held here is released so the API objects are not kept alive by .NET
         ' wrappers after the routine ends.
         If Not swModel Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swModel)
+            ReleaseComObject(swModel)
             swModel = Nothing
         End If
 
         If Not swModelView Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swModelView)
+            ReleaseComObject(swModelView)
             swModel = Nothing
         End If
 
         If Not swSelMgr Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
+            ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
 
         If Not swModelDocExt Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swModelDocExt)
+            ReleaseComObject(swModelDocExt)
             swModelDocExt = Nothing
         End If
 
         If Not swFeat Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swFeat)
+            ReleaseComObject(swFeat)
             swFeat = Nothing
         End If
 
         If Not SwSKMgr Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(SwSKMgr)
+            ReleaseComObject(SwSKMgr)
             SwSKMgr = Nothing
 
         End If
 
         If Not SkLine Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(SkLine)
+            ReleaseComObject(SkLine)
             SkLine = Nothing
 
         End If
 
         If Not swSketchMgr Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSketchMgr)
+            ReleaseComObject(swSketchMgr)
             swSketchMgr = Nothing
 
         End If
 
         If Not sCalloutObject Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sCalloutObject)
+            ReleaseComObject(sCalloutObject)
             sCalloutObject = Nothing
         End If
 
         If Not aktSketch Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(aktSketch)
+            ReleaseComObject(aktSketch)
             aktSketch = Nothing
 
         End If
         If Not swSketchArc Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSketchArc)
+            ReleaseComObject(swSketchArc)
             swSketchArc = Nothing
 
         End If
         If Not sketchFeat Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sketchFeat)
+            ReleaseComObject(sketchFeat)
             sketchFeat = Nothing
 
         End If
 
 
         If Not swAxisFeat Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swAxisFeat)
+            ReleaseComObject(swAxisFeat)
             swAxisFeat = Nothing
 
         End If
 
         If Not swFeature Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swFeature)
+            ReleaseComObject(swFeature)
             swFeature = Nothing
 
         End If
 
 
         If Not swSelData Is Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSelData)
+            ReleaseComObject(swSelData)
             swSelData = Nothing
 
         End If
@@ -384,7 +384,7 @@ Partial Module SW
 
             For i = 0 To skPathSegments.Length - 1
                 If Not skPathSegments(i) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(skPathSegments(i))
+                    ReleaseComObject(skPathSegments(i))
                     skPathSegments(i) = Nothing
                 End If
             Next i
@@ -395,7 +395,7 @@ Partial Module SW
 
             For body = 0 To rawBodies2.Length - 1
                 If Not rawBodies2(body) Is Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(rawBodies2(body))
+                    ReleaseComObject(rawBodies2(body))
                     rawBodies2(body) = Nothing
 
                 End If

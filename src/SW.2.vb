@@ -120,23 +120,23 @@ Partial Module SW
 
         'Release the COM objects
         If (Not myAttributeDef Is Nothing) Then
-            Marshal.ReleaseComObject(myAttributeDef)
+            ReleaseComObject(myAttributeDef)
             myAttributeDef = Nothing
         End If
         If (Not paramSrc Is Nothing) Then
-            Marshal.ReleaseComObject(paramSrc)
+            ReleaseComObject(paramSrc)
             paramSrc = Nothing
         End If
         If (Not swMisc Is Nothing) Then
-            Marshal.ReleaseComObject(swMisc)
+            ReleaseComObject(swMisc)
             swMisc = Nothing
         End If
         If (Not paramDest Is Nothing) Then
-            Marshal.ReleaseComObject(paramDest)
+            ReleaseComObject(paramDest)
             paramDest = Nothing
         End If
         If (Not swSelMgr Is Nothing) Then
-            Marshal.ReleaseComObject(swSelMgr)
+            ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
     End Sub

@@ -191,10 +191,10 @@ Err_:
         End Try
 
         If Not swModel Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swModel) : swModel = Nothing
+            ReleaseComObject(swModel) : swModel = Nothing
         End If
         If Not swDraw Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swDraw) : swDraw = Nothing
+            ReleaseComObject(swDraw) : swDraw = Nothing
         End If
 
     End Sub
@@ -207,6 +207,25 @@ Err_:
         ' Nothing becomes 0 as an Integer.
         Return Nothing
     End Function
+
+    ''' <summary>
+    ''' Shows the prompt and waits for the user's click in the drawing; x and y get the picked point.
+    ''' </summary>
+    Private Sub Getselpoint(ByRef model As ModelDoc2, ByRef x As Double, ByRef y As Double, ByRef prompt As String)
+        Dim drawing As DrawingDoc = model
+        Dim point As Object
+        Dim handler As DDrawingDocEvents_NewSelectionNotifyEventHandler = AddressOf NewSelectionNotify
+        klickpoint = False
+        AddHandler drawing.NewSelectionNotify, handler
+        SWApp.Frame.SetStatusBarText(prompt)
+        Do While Not klickpoint
+            System.Windows.Forms.Application.DoEvents()
+        Loop
+        RemoveHandler drawing.NewSelectionNotify, handler
+        point = model.SelectionManager.GetSelectionPoint2(model.SelectionManager.GetSelectedObjectCount2(-1), -1)
+        x = point(0)
+        y = point(1)
+    End Sub
 
 End Module
 End Namespace

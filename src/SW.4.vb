@@ -763,7 +763,7 @@ Partial Module SW
 
         ' The picture is released outside the Try, so this also happens after an error.
         If (sketchPic IsNot Nothing) Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sketchPic)
+            ReleaseComObject(sketchPic)
             sketchPic = Nothing
         End If
     End Sub

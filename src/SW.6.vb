@@ -5,7 +5,7 @@ Imports SolidWorks.Interop.swconst
 Namespace SyroTec
 Partial Module SW
 
-    Public Sub SaveLinienXMLtoCAD(ByRef SWPart As ModelDoc2, ByRef swFeat As Object, ByRef objXML As Xml.XmlDocument)
+    Public Sub SaveLinienXMLtoCAD(ByRef SWPart As ModelDoc2, ByRef swFeat As Object, ByRef objXML As System.Xml.XmlDocument)
         Dim aaa, FeatureData
         Dim objBox As Object = Nothing
         Dim objSelMgr As SelectionMgr
@@ -77,24 +77,24 @@ Partial Module SW
         ' Explicit releases keep the add-in from holding SOLIDWORKS COM objects until garbage
         ' collection.
         If Not aaa Is Nothing Then
-            Marshal.ReleaseComObject(aaa)
+            ReleaseComObject(aaa)
             aaa = Nothing
         End If
         If Not FeatureData Is Nothing Then
-            Marshal.ReleaseComObject(FeatureData)
+            ReleaseComObject(FeatureData)
             FeatureData = Nothing
         End If
         If Not objBox Is Nothing Then
-            Marshal.ReleaseComObject(objBox)
+            ReleaseComObject(objBox)
             objBox = Nothing
         End If
         If Not objSelMgr Is Nothing Then
-            Marshal.ReleaseComObject(objSelMgr)
+            ReleaseComObject(objSelMgr)
             objSelMgr = Nothing
         End If
     End Sub
 
-    Public Sub MakeBohrung(ByRef part As ModelDoc2, ByRef Ebene1 As String, ByRef xmlDoc As Xml.XmlDocument)
+    Public Sub MakeBohrung(ByRef part As ModelDoc2, ByRef Ebene1 As String, ByRef xmlDoc As System.Xml.XmlDocument)
         Dim objExt As ModelDocExtension = Nothing
         Dim objCallout As Callout = Nothing
         Dim objSelData As SelectData = Nothing
@@ -156,23 +156,23 @@ Partial Module SW
         End If
 
         If Not objExt Is Nothing Then
-            Marshal.ReleaseComObject(objExt)
+            ReleaseComObject(objExt)
             objExt = Nothing
         End If
         If Not objCallout Is Nothing Then
-            Marshal.ReleaseComObject(objCallout)
+            ReleaseComObject(objCallout)
             objCallout = Nothing
         End If
         If Not objSelData Is Nothing Then
-            Marshal.ReleaseComObject(objSelData)
+            ReleaseComObject(objSelData)
             objSelData = Nothing
         End If
         If Not objSelMgr Is Nothing Then
-            Marshal.ReleaseComObject(objSelMgr)
+            ReleaseComObject(objSelMgr)
             objSelMgr = Nothing
         End If
         If Not objLine Is Nothing Then
-            Marshal.ReleaseComObject(objLine)
+            ReleaseComObject(objLine)
             objLine = Nothing
         End If
     End Sub

@@ -612,64 +612,64 @@ Partial Module SW
         End Try
         '----------------------------------Release resources------------------------------------------
         If Not Part Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Part)
+            ReleaseComObject(Part)
             Part = Nothing
         End If
 
         If Not swModelView Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swModelView)
+            ReleaseComObject(swModelView)
             Part = Nothing
         End If
 
         If Not swFeatMgr Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swFeatMgr)
+            ReleaseComObject(swFeatMgr)
             swFeatMgr = Nothing
         End If
 
         If Not Sketch Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Sketch)
+            ReleaseComObject(Sketch)
             Sketch = Nothing
         End If
 
         If Not swModelDocExt Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swModelDocExt)
+            ReleaseComObject(swModelDocExt)
             swModelDocExt = Nothing
         End If
 
         If Not firstFeature Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(firstFeature)
+            ReleaseComObject(firstFeature)
             firstFeature = Nothing
         End If
 
         If Not SelectionMgr Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(SelectionMgr)
+            ReleaseComObject(SelectionMgr)
             SelectionMgr = Nothing
         End If
 
         If Not Select_Data Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Select_Data)
+            ReleaseComObject(Select_Data)
             Select_Data = Nothing
         End If
 
         If Not SwCallout Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(SwCallout)
+            ReleaseComObject(SwCallout)
             SwCallout = Nothing
         End If
 
         If Not SwLine Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(SwLine)
+            ReleaseComObject(SwLine)
             SwLine = Nothing
         End If
 
         If Not swFeature Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(swFeature)
+            ReleaseComObject(swFeature)
             swFeature = Nothing
         End If
 
         If Not refPlanes Is Nothing Then
             For i = 0 To refPlanes.Length - 1
                 If Not refPlanes(i) Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(refPlanes(i))
+                    ReleaseComObject(refPlanes(i))
                     refPlanes(i) = Nothing
                 End If
             Next

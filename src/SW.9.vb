@@ -362,63 +362,63 @@ Partial Module SW
         ' The COM references are released in every path so the add-in holds no API objects after
         ' the call.
         If Not Part Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Part)
+            ReleaseComObject(Part)
             Part = Nothing
         End If
 
         If Not ModView Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(ModView)
+            ReleaseComObject(ModView)
             Part = Nothing
         End If
 
         If Not SMgr Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(SMgr)
+            ReleaseComObject(SMgr)
             SMgr = Nothing
         End If
 
         If Not skman Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(skman)
+            ReleaseComObject(skman)
             skman = Nothing
         End If
 
         If Not Modext Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Modext)
+            ReleaseComObject(Modext)
             Modext = Nothing
         End If
 
         If Not firstfeat Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(firstfeat)
+            ReleaseComObject(firstfeat)
             firstfeat = Nothing
         End If
 
         If Not selData Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(selData)
+            ReleaseComObject(selData)
             selData = Nothing
         End If
 
         If Not RefPlane Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(RefPlane)
+            ReleaseComObject(RefPlane)
             RefPlane = Nothing
         End If
 
         If Not sketch Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(sketch)
+            ReleaseComObject(sketch)
             sketch = Nothing
         End If
 
         If Not Gearaxis Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Gearaxis)
+            ReleaseComObject(Gearaxis)
             Gearaxis = Nothing
         End If
 
         If Not wirbelsketch Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(wirbelsketch)
+            ReleaseComObject(wirbelsketch)
             wirbelsketch = Nothing
         End If
 
 
         If Not Callout Is Nothing Then
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(Callout)
+            ReleaseComObject(Callout)
             Callout = Nothing
         End If
 
@@ -426,7 +426,7 @@ Partial Module SW
         If body IsNot Nothing Then
             For i = 0 To body.Length - 1
                 If Not body(i) Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(body(i))
+                    ReleaseComObject(body(i))
                     body(i) = Nothing
                 End If
             Next
@@ -434,7 +434,7 @@ Partial Module SW
         If refplanes IsNot Nothing Then
             For i = 0 To refplanes.Length - 1
                 If Not refplanes(i) Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(refplanes(i))
+                    ReleaseComObject(refplanes(i))
                     refplanes(i) = Nothing
                 End If
             Next
@@ -442,7 +442,7 @@ Partial Module SW
         If Cutprofiles IsNot Nothing Then
             For i = 0 To Cutprofiles.Length - 1
                 If Not Cutprofiles(i) Is Nothing Then
-                    System.Runtime.InteropServices.Marshal.ReleaseComObject(Cutprofiles(i))
+                    ReleaseComObject(Cutprofiles(i))
                     Cutprofiles(i) = Nothing
                 End If
             Next

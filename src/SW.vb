@@ -205,37 +205,37 @@ Partial Module SW
 
         'Release objects
         If IsNothing(SWNote) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(SWNote)
+            ReleaseComObject(SWNote)
             SWNote = Nothing
         End If
 
         If IsNothing(selmgr) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(selmgr)
+            ReleaseComObject(selmgr)
             selmgr = Nothing
         End If
 
         If IsNothing(selobj) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(selobj)
+            ReleaseComObject(selobj)
             selobj = Nothing
         End If
 
         If IsNothing(seltxtformat) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(seltxtformat)
+            ReleaseComObject(seltxtformat)
             seltxtformat = Nothing
         End If
 
         If IsNothing(swAnnot) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swAnnot)
+            ReleaseComObject(swAnnot)
             swAnnot = Nothing
         End If
 
         If IsNothing(swmodel) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swmodel)
+            ReleaseComObject(swmodel)
             swmodel = Nothing
         End If
 
         If IsNothing(swCallout) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swCallout)
+            ReleaseComObject(swCallout)
             swCallout = Nothing
         End If
 
@@ -369,27 +369,27 @@ Partial Module SW
 
         'Release objects
         If IsNothing(swAttDefC) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swAttDefC)
+            ReleaseComObject(swAttDefC)
             swAttDefC = Nothing
         End If
 
         If IsNothing(vPropArr) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(vPropArr)
+            ReleaseComObject(vPropArr)
             vPropArr = Nothing
         End If
 
         If IsNothing(swAttC) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swAttC)
+            ReleaseComObject(swAttC)
             swAttC = Nothing
         End If
 
         If IsNothing(swParameterC) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swParameterC)
+            ReleaseComObject(swParameterC)
             swParameterC = Nothing
         End If
 
         If IsNothing(swSelMgrC) = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgrC)
+            ReleaseComObject(swSelMgrC)
             swSelMgrC = Nothing
         End If
 

@@ -552,54 +552,54 @@ Partial Module SW
 
         ' The COM references taken above are released here, whether the import succeeded or not.
         If swModel IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swModel)
+            ReleaseComObject(swModel)
             swModel = Nothing
         End If
 
         If Selmgr IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(Selmgr)
+            ReleaseComObject(Selmgr)
             Selmgr = Nothing
         End If
 
         If swFeat IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swFeat)
+            ReleaseComObject(swFeat)
             swFeat = Nothing
         End If
 
         If swFeat_Cut IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swFeat_Cut)
+            ReleaseComObject(swFeat_Cut)
             swFeat_Cut = Nothing
         End If
 
         If swSubFeat IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSubFeat)
+            ReleaseComObject(swSubFeat)
             swSubFeat = Nothing
         End If
 
         If swRevFeatData IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swRevFeatData)
+            ReleaseComObject(swRevFeatData)
             swRevFeatData = Nothing
         End If
 
         If axis IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(axis)
+            ReleaseComObject(axis)
             swRevFeatData = Nothing
         End If
 
         If swSketch IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSketch)
+            ReleaseComObject(swSketch)
             swSketch = Nothing
         End If
 
         If sketchpoint IsNot Nothing Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(sketchpoint)
+            ReleaseComObject(sketchpoint)
             sketchpoint = Nothing
         End If
 
         If vSketchSegments IsNot Nothing Then
             For idx As Integer = 0 To vSketchSegments.Length - 1
                 If vSketchSegments(idx) IsNot Nothing Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(vSketchSegments(idx))
+                    ReleaseComObject(vSketchSegments(idx))
                     vSketchSegments(idx) = Nothing
                 End If
             Next

@@ -408,43 +408,43 @@ Partial Module SW
         ' Releases the COM references held here instead of waiting for garbage collection. Early
         ' exits by GoTo do not pass through this block.
         If Part Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(Part)
+            ReleaseComObject(Part)
             Part = Nothing
         End If
         If swSelMgr Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swSelMgr)
+            ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
         If swModel Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swModel)
+            ReleaseComObject(swModel)
             swModel = Nothing
         End If
         If dropref Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(dropref)
+            ReleaseComObject(dropref)
             dropref = Nothing
         End If
         If openpart Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(openpart)
+            ReleaseComObject(openpart)
             openpart = Nothing
         End If
         If myfeature Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(myfeature)
+            ReleaseComObject(myfeature)
             myfeature = Nothing
         End If
         If swComp Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(swComp)
+            ReleaseComObject(swComp)
             swComp = Nothing
         End If
         If Att Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(Att)
+            ReleaseComObject(Att)
             Att = Nothing
         End If
         If attrdef Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(attrdef)
+            ReleaseComObject(attrdef)
             attrdef = Nothing
         End If
         If aEntity Is Nothing = False Then
-            Runtime.InteropServices.Marshal.ReleaseComObject(aEntity)
+            ReleaseComObject(aEntity)
             aEntity = Nothing
         End If
         ' Each stored entity is its own COM reference and is released one by one; slot 0 is
@@ -452,7 +452,7 @@ Partial Module SW
         If feat Is Nothing = False Then
             For i = 0 To feat.Length - 1
                 If feat(i) Is Nothing = False Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(feat(i))
+                    ReleaseComObject(feat(i))
                     feat(i) = Nothing
                 End If
             Next
@@ -460,7 +460,7 @@ Partial Module SW
         If Bodies Is Nothing = False Then
             For i = 0 To Bodies.Length - 1
                 If Bodies(i) Is Nothing = False Then
-                    Runtime.InteropServices.Marshal.ReleaseComObject(Bodies(i))
+                    ReleaseComObject(Bodies(i))
                     Bodies(i) = Nothing
                 End If
             Next

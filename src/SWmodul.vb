@@ -11,8 +11,8 @@ Partial Module SW
         Dim swSelectData As SolidWorks.Interop.sldworks.SelectData
         Dim lines(0) As Object
         Dim swSketchP As SolidWorks.Interop.sldworks.SketchPoint
-        Dim rootnode As Xml.XmlElement
-        Dim attr As Xml.XmlAttribute
+        Dim rootnode As System.Xml.XmlElement
+        Dim attr As System.Xml.XmlAttribute
         Dim inHollowline(0) As Object
         Dim swDimension As Object = Nothing
         Dim swVHLines() As SolidWorks.Interop.sldworks.SketchLine
@@ -359,20 +359,20 @@ Partial Module SW
         End If
 
         If Not swSketchP Is Nothing Then
-            Marshal.ReleaseComObject(swSketchP)
+            ReleaseComObject(swSketchP)
             swSketchP = Nothing
         End If
         If Not swDimension Is Nothing Then
-            Marshal.ReleaseComObject(swDimension)
+            ReleaseComObject(swDimension)
             swDimension = Nothing
         End If
 
         If Not swSelectData Is Nothing Then
-            Marshal.ReleaseComObject(swSelectData)
+            ReleaseComObject(swSelectData)
             swSelectData = Nothing
         End If
         If Not swSelMgr Is Nothing Then
-            Marshal.ReleaseComObject(swSelMgr)
+            ReleaseComObject(swSelMgr)
             swSelMgr = Nothing
         End If
         ' Every created line is followed by a ReDim Preserve, so the last slot of lines is always
@@ -380,7 +380,7 @@ Partial Module SW
         If Not lines Is Nothing Then
             For i As Integer = 0 To lines.Length - 1
                 If Not lines(i) Is Nothing Then
-                    Marshal.ReleaseComObject(lines(i))
+                    ReleaseComObject(lines(i))
                     lines(i) = Nothing
                 End If
             Next
@@ -388,7 +388,7 @@ Partial Module SW
         If Not inHollowline Is Nothing Then
             For i As Integer = 0 To inHollowline.Length - 1
                 If Not inHollowline(i) Is Nothing Then
-                    Marshal.ReleaseComObject(inHollowline(i))
+                    ReleaseComObject(inHollowline(i))
                     inHollowline(i) = Nothing
                 End If
             Next
@@ -396,7 +396,7 @@ Partial Module SW
         If Not swVHLines Is Nothing Then
             For i As Integer = 0 To swVHLines.Length - 1
                 If Not swVHLines(i) Is Nothing Then
-                    Marshal.ReleaseComObject(swVHLines(i))
+                    ReleaseComObject(swVHLines(i))
                     swVHLines(i) = Nothing
                 End If
             Next

@@ -13,8 +13,6 @@ Partial Public Class SWSKAddin
     ''' </summary>
     Private Declare Ansi Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" (ByVal lpLibFileName As String) As Long
 
-    Private Property iSwApp() As SldWorks
-
     ''' <summary>
     ''' Tries up to four sources in a fixed order: registry, JAVA_HOME, the icedtea-web Cache.json,
     ''' then the java element of eAssistant.xml. Each later source runs only while
@@ -243,7 +241,7 @@ Partial Public Class SWSKAddin
     ''' RemoveMenu finds the menu by its text, so the title must be chosen the same way for the
     ''' MISATRO and SK variants.
     ''' </summary>
-    Public Function DisconnectFromSW() As Boolean
+    Public Function DisconnectFromSW() As Boolean Implements SwAddin.DisconnectFromSW
         Dim titel As String
         If misatroVersion Then
             titel = lang.getText("title_MISATRO")
@@ -259,8 +257,8 @@ Partial Public Class SWSKAddin
         ' Logout and destroy run only in the non-MISATRO variant, and only when eaCreateRet is 0.
         If Not misatroVersion And eaCreateRet = 0 Then
 
-            MISATRO_ea_logout()
-            MISATRO_destroy()
+            TBK_ea_logout()
+            TBK_destroy()
 
         End If
 
@@ -270,7 +268,7 @@ Partial Public Class SWSKAddin
 
             ' Releases the COM reference before the field is cleared. GC.Collect afterwards
             ' finalizes any remaining wrappers.
-            System.Runtime.InteropServices.Marshal.ReleaseComObject(SW.SWApp)
+            ReleaseComObject(SW.SWApp)
             SW.SWApp = Nothing
 
         End If

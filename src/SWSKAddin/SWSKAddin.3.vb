@@ -5,7 +5,7 @@ Imports System.Xml
 
 Namespace SyroTec.SWSKAddin
 Partial Public Class SWSKAddin
-    Inherits SwAddin
+    Implements SwAddin
 
 
 #Region "Menüstruktur"

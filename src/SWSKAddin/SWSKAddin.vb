@@ -29,10 +29,6 @@ Partial Public Class SWSKAddin
     End Sub
 
 #Region "SolidWorks Registration"
-    Private Declare Ansi Function LoadLibrary Lib "kernel32" Alias "LoadLibraryA" ( _
-         ByVal lpLibFileName As String _
-         ) As Long
-
 
   <ComRegisterFunction()> _
   Public Shared Sub RegisterFunction(ByVal t As System.Type)
