@@ -26,6 +26,20 @@ Module TestEnvironment
         Return Path.Combine(DataDir, name)
     End Function
 
+    ''' <summary>The document's features of one type, sub-features included, in tree order.</summary>
+    Public Function FeaturesOfType(doc As ModelDoc2, typeName As String) As List(Of Feature)
+        Return doc.AllFeatures().FindAll(Function(f) f.GetTypeName() = typeName)
+    End Function
+
+    ''' <summary>The calculation that SavedatatoCAD stored in the document, or Nothing.</summary>
+    Public Function StoredCalculation(doc As ModelDoc2) As String
+        For Each attribute In doc.Attributes
+            Dim data As Parameter = attribute.GetParameter("GALBEDOR_eACalculation_Data")
+            If data IsNot Nothing Then Return data.GetStringValue()
+        Next
+        Return Nothing
+    End Function
+
     ''' <summary>
     ''' Runs action and answers each message box it shows with answer; returns the texts shown.
     ''' </summary>
