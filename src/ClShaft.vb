@@ -8,14 +8,19 @@ Namespace SyroTec
 Class ClShaft
     Private segments As New List(Of ClShaftSegment)
     Private hollowSegments As New List(Of ClShaftSegment)
+    Public XML_Data As XmlDocument
+    Public id As String
 
     ''' <summary>
-    ''' Reads the "Segment" and "HollowSegment" elements. True when the shaft has at least one
-    ''' segment.
+    ''' Reads the "Segment" and "HollowSegment" elements and the id of "userInfo". True when the
+    ''' shaft has at least one segment; only then is the document kept.
     ''' </summary>
     Public Function SetData(ByRef objCalcXML As XmlDocument) As Boolean
         segments = ReadSegments(objCalcXML.GetElementsByTagName("Segment"))
         hollowSegments = ReadSegments(objCalcXML.GetElementsByTagName("HollowSegment"))
+        Dim nodes As XmlNodeList = objCalcXML.GetElementsByTagName("userInfo")
+        If nodes(0) IsNot Nothing Then id = XML.GetAttrValue(nodes(0), "id")
+        If segments.Count > 0 Then XML_Data = objCalcXML
         Return segments.Count > 0
     End Function
 
@@ -27,6 +32,14 @@ Class ClShaft
             result.Add(segment)
         Next
         Return result
+    End Function
+
+    Public Function CountSegments() As Integer
+        Return segments.Count
+    End Function
+
+    Public Function GetSegment(ByVal index As Integer) As ClShaftSegment
+        Return segments(index)
     End Function
 
     Public Function CountHollowSegments() As Integer
