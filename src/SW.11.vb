@@ -31,6 +31,7 @@ Partial Module SW
         Dim distb As Double
         Dim pfadArray(,) As Double = Nothing
         Dim pfad() As Double
+        Dim a As Integer
         Dim aint As Integer
         Dim feature As Integer
         Dim Templatepath As String = ""
@@ -81,15 +82,13 @@ Partial Module SW
             ' The first three reference planes in tree order: front (sketches), top and right
             ' (they meet in the gear axis).
             firstfeat = Part.FirstFeature
-            aint = 0
-            Do While firstfeat IsNot Nothing And aint < 3
+            Do While firstfeat IsNot Nothing And a < 3
                 If firstfeat.GetTypeName = "RefPlane" Then
-                    planename(aint) = firstfeat.name
-                    aint += 1
+                    planename(a) = firstfeat.name
+                    a += 1
                 End If
                 firstfeat = firstfeat.GetNextFeature
             Loop
-            aint = 0
 
             ' Grundkörper: the circles of the tip diameter and of Innendurchmesser, extruded by b.
             skman.AddToDB = True
@@ -105,6 +104,7 @@ Partial Module SW
             Part.ClearSelection2(True)
             Modext.SelectByID2(planename(0), "PLANE", 0, 0, 0, False, aint, Nothing, 0)
             skman.InsertSketch(True)
+            ' rotation, xToothCut, dista and distb stay 0: the gap lies on the y axis as in the data.
             Profilerzeugen(Part, rotation, xToothCut, dista, distb)
             sketch = Part.GetActiveSketch2
 
@@ -220,20 +220,18 @@ Partial Module SW
         skman.CreateSpline2(ProfilWerte(lage, fl2), True)
 
         ' The tip edge runs from the flank to the corner where the closing curve starts.
-        If gear.KK Then
-            kante1 = gear.KK1array
-            kante2 = gear.KK2array
+        If gear.KK Or gear.hasKopfkantenerzeuger Then
+            If gear.KK Then
+                kante1 = gear.KK1array
+                kante2 = gear.KK2array
+            Else
+                kante1 = gear.KKE1array
+                kante2 = gear.KKE2array
+            End If
             skman.CreateSpline2(ProfilWerte(lage, kante1), True)
             skman.CreateSpline2(ProfilWerte(lage, kante2), True)
             ecke1 = kante1(0)
-            ecke2 = kante2(1)
-        ElseIf gear.hasKopfkantenerzeuger Then
-            kante1 = gear.KKE1array
-            kante2 = gear.KKE2array
-            skman.CreateSpline2(ProfilWerte(lage, kante1), True)
-            skman.CreateSpline2(ProfilWerte(lage, kante2), True)
-            ecke1 = kante1(0)
-            ecke2 = kante2(gear.KKE2length - 1)
+            ecke2 = kante2(kante2.Length - 1)
         ElseIf gear.hasKopfkantenrundung Then
             kante1 = gear.KR1array
             kante2 = gear.KR2array
