@@ -323,8 +323,27 @@ error_handler:
         End If
     End Function
 
-    Public Function SavedData(ByRef xmlStr As String, ByRef calctype As String, Optional ByRef hstype As Short = 0) As String
+    ''' <summary>
+    ''' The calculation exchange file: eAssistantCAD.xml in the folder of the temp setting, else in
+    ''' the TEMP or TMP folder.
+    ''' </summary>
+    Public Function CalcFileName() As String
         Dim tmpDir As String
+        If tempDir = "" Then
+            tmpDir = System.Environment.GetEnvironmentVariable("temp")
+            If tmpDir = "" Then
+                tmpDir = System.Environment.GetEnvironmentVariable("tmp")
+            End If
+            If tmpDir = "" Then
+                tmpDir = "C:\eAssistant_temp"
+            End If
+        Else
+            tmpDir = tempDir
+        End If
+        CalcFileName = tmpDir & "\eAssistantCAD.xml"
+    End Function
+
+    Public Function SavedData(ByRef xmlStr As String, ByRef calctype As String, Optional ByRef hstype As Short = 0) As String
         SavedData = ""
         Dim xmlOBJ As New XmlDocument
         If (xmlStr = "---") Then
@@ -351,18 +370,7 @@ error_handler:
                         End If
 
                     End If
-                    If tempDir = "" Then
-                        tmpDir = System.Environment.GetEnvironmentVariable("temp")
-                        If tmpDir = "" Then
-                            tmpDir = System.Environment.GetEnvironmentVariable("tmp")
-                        End If
-                        If tmpDir = "" Then
-                            tmpDir = "C:\eAssistant_temp"
-                        End If
-                    Else
-                        tmpDir = tempDir
-                    End If
-                    SavedData = tmpDir & "\eAssistantCAD.xml"
+                    SavedData = CalcFileName()
                     xmlOBJ.Save(SavedData)
 
                 End If

@@ -281,10 +281,12 @@ Partial Public Class SWSKAddin
     Sub SetLanguageD()
         activeLang = "german"
         Call XML.SetLanguage(activeLang)
+        InitLang(langtype)
     End Sub
     Sub SetLanguageE()
         activeLang = "english"
         Call XML.SetLanguage(activeLang)
+        InitLang(langtype)
     End Sub
     ''' <summary>
     ''' Menu update callback value: 1 means enabled, and adding 2 shows the check mark. Only the

@@ -28,6 +28,140 @@ Partial Public Class SWSKAddin
     Public Sub New()
     End Sub
 
+#Region "SwAddin Implementation"
+
+    ''' <summary>
+    ''' The menu: submenu text key (empty: directly in the menu), item text key (empty: a
+    ''' separator), callback, update callback, and "D" for items that need a drawing.
+    ''' </summary>
+    Private Shared ReadOnly menuItems As String(,) = {
+        {"menu_modules", "MnuCompressionSpring", "MnuCompressionSpring", "", ""},
+        {"menu_modules", "MnuExtensionSpring", "MnuExtensionSpring", "", ""},
+        {"menu_modules", "MnuFeatherKey", "MnuFeatherKey", "", ""},
+        {"menu_modules", "MnuFitCalculcation", "MnuFitCalculcation", "", ""},
+        {"menu_modules", "MnuHardnessConversion", "MnuHardnessConversion", "", ""},
+        {"menu_modules", "MnuInterferenceFit", "MnuInterferenceFit", "", ""},
+        {"menu_modules", "MnuInvoluteSplines", "MnuInvoluteSplines", "", ""},
+        {"menu_modules", "Mnu_BevelGearStraight", "Mnu_BevelGearStraight", "", ""},
+        {"menu_modules", "Mnu_BevelGearSpiral", "Mnu_BevelGearSpiral", "", ""},
+        {"menu_modules", "Mnu_BevelGearHypoid", "Mnu_BevelGearHypoid", "", ""},
+        {"menu_modules", "MnuExternalGear", "MnuExternalGear", "", ""},
+        {"menu_modules", "MnuInternalGear", "MnuInternalGear", "", ""},
+        {"menu_modules", "MnuGearRack", "MnuGearRack", "", ""},
+        {"menu_modules", "MnuSpurGearPair", "MnuSpurGearPair", "", ""},
+        {"menu_modules", "MnuPlanetaryGearTrain", "MnuPlanetaryGearTrain", "", ""},
+        {"menu_modules", "MnuGearTrain3", "MnuGearTrain3", "", ""},
+        {"menu_modules", "MnuGearTrain4", "MnuGearTrain4", "", ""},
+        {"menu_modules", "MnuWormGear", "MnuWormGear", "", ""},
+        {"menu_modules", "MnuHirthConnection", "MnuHirthConnection", "", ""},
+        {"menu_modules", "MnuSerratedShaft", "MnuSerratedShaft", "", ""},
+        {"menu_modules", "MnuSplinedShaft", "MnuSplinedShaft", "", ""},
+        {"menu_modules", "MnuShaft", "MnuShaft", "", ""},
+        {"menu_modules", "MnuShaftDimension", "MnuShaftDimension", "", ""},
+        {"menu_modules", "MnuRollerBearings", "MnuRollerBearings", "", ""},
+        {"menu_modules", "MnuBoltDim", "MnuBoltDim", "", ""},
+        {"menu_modules", "Mnubolt", "Mnubolt", "", ""},
+        {"menu_modules", "MnuPinbolt", "MnuPinbolt", "", ""},
+        {"menu_modules", "MnuClampConnection", "MnuClampConnection", "", ""},
+        {"menu_modules", "MnuTimingbelt", "MnuTimingbelt", "", ""},
+        {"menu_parts", "MnuPartExternalGear", "MnuPartExternalGear", "", ""},
+        {"menu_parts", "MnuPartInternalGear", "MnuPartInternalGear", "", ""},
+        {"menu_parts", "MnuPartSpurgear1", "MnuPartSpurgear1", "", ""},
+        {"menu_parts", "MnuPartSpurgear2", "MnuPartSpurgear2", "", ""},
+        {"menu_parts", "MnuPartSpurgear3", "MnuPartSpurgear3", "", ""},
+        {"menu_parts", "MnuPartSpurgear4", "MnuPartSpurgear4", "", ""},
+        {"menu_parts", "MnuPartGearRack1", "MnuPartGearRack1", "", ""},
+        {"menu_parts", "MnuPartGearRack2", "MnuPartGearRack2", "", ""},
+        {"menu_parts", "MnuPartBevelgear1", "MnuPartBevelgear1", "", ""},
+        {"menu_parts", "MnuPartBevelgear2", "MnuPartBevelgear2", "", ""},
+        {"menu_parts", "MnuPartHirth1", "MnuPartHirth1", "", ""},
+        {"menu_parts", "MnuPartHirth2", "MnuPartHirth2", "", ""},
+        {"menu_parts", "mnuZahnwelle1", "mnuZahnwelle1", "", ""},
+        {"menu_parts", "mnuZahnwelle2", "mnuZahnwelle2", "", ""},
+        {"menu_parts", "mnuKerb1", "mnuKerb1", "", ""},
+        {"menu_parts", "mnuKerb2", "mnuKerb2", "", ""},
+        {"menu_parts", "mnuProfil1", "mnuProfil1", "", ""},
+        {"menu_parts", "mnuProfil2", "mnuProfil2", "", ""},
+        {"menu_parts", "MnuPartShaft", "MnuPartShaft", "", ""},
+        {"menu_prodat", "MnuPartExternalGear", "mnuprodatExternalGear", "", ""},
+        {"menu_prodat", "MnuPartInternalGear", "mnuprodatInternalGear", "", ""},
+        {"menu_prodat", "MnuPartSpurgear1", "mnuprodatRad1", "", ""},
+        {"menu_prodat", "MnuPartSpurgear2", "mnuprodatRad2", "", ""},
+        {"menu_prodat", "MnuPartSpurgear3", "mnuprodatRad3", "", ""},
+        {"menu_prodat", "MnuPartSpurgear4", "mnuprodatRad4", "", ""},
+        {"menu_prodat", "MnuPartGearRack1", "mnuprodatGearRackPinion", "", ""},
+        {"menu_prodat", "MnuPartGearRack2", "mnuprodatGearRack", "", ""},
+        {"menu_prodat", "MnuPartBevelgear1", "mnuprodatKegelrad1", "", ""},
+        {"menu_prodat", "MnuPartBevelgear2", "mnuprodatKegelrad2", "", ""},
+        {"menu_prodat", "mnuZahnwelle1", "mnuprodatZahnwelle1", "", ""},
+        {"menu_prodat", "mnuZahnwelle2", "mnuprodatZahnwelle2", "", ""},
+        {"menu_prodat", "MnuPartHirth1", "mnuprodatHirth1", "", ""},
+        {"menu_prodat", "MnuPartHirth2", "mnuprodatHirth2", "", ""},
+        {"menu_prodatView", "MnuPartExternalGear", "mnuprodatExternalGearAnsicht", "", "D"},
+        {"menu_prodatView", "MnuPartInternalGear", "mnuprodatInternalGearAnsicht", "", "D"},
+        {"menu_prodatView", "MnuPartSpurgear1", "mnuprodatRadAnsicht1", "", "D"},
+        {"menu_prodatView", "MnuPartSpurgear2", "mnuprodatRadAnsicht2", "", "D"},
+        {"menu_prodatView", "MnuPartSpurgear3", "mnuprodatRadAnsicht3", "", "D"},
+        {"menu_prodatView", "MnuPartSpurgear4", "mnuprodatRadAnsicht4", "", "D"},
+        {"menu_prodatView", "MnuPartGearRack1", "mnuprodatGearRackPinionAnsicht", "", "D"},
+        {"menu_prodatView", "MnuPartGearRack2", "mnuprodatGearRackAnsicht", "", "D"},
+        {"menu_prodatView", "MnuPartBevelgear1", "mnuprodatKegelradAnsicht1", "", "D"},
+        {"menu_prodatView", "MnuPartBevelgear2", "mnuprodatKegelradAnsicht2", "", "D"},
+        {"menu_prodatView", "mnuZahnwelle1", "mnuprodatZahnwelleAnsicht1", "", "D"},
+        {"menu_prodatView", "mnuZahnwelle2", "mnuprodatZahnwelleAnsicht2", "", "D"},
+        {"menu_prodatView", "MnuPartHirth1", "mnuprodatHirthAnsicht1", "", "D"},
+        {"menu_prodatView", "MnuPartHirth2", "mnuprodatHirthAnsicht2", "", "D"},
+        {"menu_language", "SetLanguageD", "SetLanguageD", "LangGermanUpdate", ""},
+        {"menu_language", "SetLanguageE", "SetLanguageE", "LangEnglishUpdate", ""},
+        {"", "", "mnuSep", "MnuDisabled", ""},
+        {"", "MnuOptions", "MnuOptions", "", ""},
+        {"", "MnuUserdata", "MnuUserdata", "", ""},
+        {"", "MnuAbout", "MnuAbout", "", ""},
+        {"", "Mnu_eAOnlineHelp", "Mnu_eAOnlineHelp", "", ""}}
+
+    ''' <summary>
+    ''' Called by SolidWorks when it loads the add-in: takes the host, reads the settings and the
+    ''' language, and adds the menu that DisconnectFromSW removes.
+    ''' </summary>
+    Public Function ConnectToSW(ByVal ThisSW As Object, ByVal Cookie As Integer) As Boolean Implements SwAddin.ConnectToSW
+        iSwApp = ThisSW
+        addinID = Cookie
+        SW.SWApp = iSwApp
+        sldwversion = Val(iSwApp.RevisionNumber())
+        iSwApp.SetAddinCallbackInfo(0, Me, addinID)
+
+        XML.IniXML()
+        InitLang(langtype)
+        If misatroVersion Then
+            msgboxHeadline = lang.getText("title_MISATRO")
+        Else
+            msgboxHeadline = lang.getText("title_SK")
+        End If
+        readErrorText = lang.getText("err_readfile")
+        calcfile = XML.CalcFileName()
+
+        InitJava()
+
+        For Each docType As Integer In {swDocumentTypes_e.swDocNONE, swDocumentTypes_e.swDocPART, swDocumentTypes_e.swDocASSEMBLY, swDocumentTypes_e.swDocDRAWING}
+            iSwApp.AddMenu(docType, msgboxHeadline, -1)
+            For i As Integer = 0 To menuItems.GetUpperBound(0)
+                If menuItems(i, 4) = "" Or docType = swDocumentTypes_e.swDocDRAWING Then
+                    Dim menu As String = msgboxHeadline
+                    If menuItems(i, 0) <> "" Then
+                        menu = lang.getText(menuItems(i, 0)) & "@" & msgboxHeadline
+                        iSwApp.AddMenu(docType, menu, -1)
+                    End If
+                    Dim item As String = ""
+                    If menuItems(i, 1) <> "" Then item = lang.getText(menuItems(i, 1))
+                    iSwApp.AddMenuItem2(docType, addinID, item & "@" & menu, -1, menuItems(i, 2), menuItems(i, 3), "")
+                End If
+            Next
+        Next
+        Return True
+    End Function
+
+#End Region
+
 #Region "SolidWorks Registration"
 
   <ComRegisterFunction()> _

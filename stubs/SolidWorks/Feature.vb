@@ -164,7 +164,7 @@ Namespace SolidWorks.Interop.sldworks
         Inherits Feature
         Friend ReadOnly DefinitionName As String
         Private ReadOnly owner As Entity
-        Private ReadOnly parameters As New Dictionary(Of String, Parameter)
+        Friend ReadOnly Parameters As New Dictionary(Of String, Parameter)
 
         Friend Sub New(doc As ModelDoc2, name As String, definition As AttributeDef, owner As Entity)
             MyBase.New(name, "Attribute")
@@ -172,7 +172,7 @@ Namespace SolidWorks.Interop.sldworks
             DefinitionName = definition.Name
             Me.owner = owner
             For Each parameterName In definition.ParameterNames
-                parameters(parameterName) = New Parameter
+                Parameters(parameterName) = New Parameter
             Next
         End Sub
 
@@ -184,7 +184,7 @@ Namespace SolidWorks.Interop.sldworks
 
         Public Function GetParameter(NameIn As String) As Object
             Dim p As Parameter = Nothing
-            parameters.TryGetValue(NameIn, p)
+            Parameters.TryGetValue(NameIn, p)
             Return p
         End Function
 
@@ -244,17 +244,17 @@ Namespace SolidWorks.Interop.sldworks
     ''' <summary>A sketch dimension: its name and its value in metres.</summary>
     Public Class Dimension
         Public Property Name As String
-        Private ReadOnly sketchName As String
+        Friend ReadOnly SketchName As String
         Public Property SystemValue As Double
 
         Friend Sub New(name As String, sketchName As String, value As Double)
             Me.Name = name
-            Me.sketchName = sketchName
+            Me.SketchName = sketchName
             SystemValue = value
         End Sub
 
         Public Function GetNameForSelection() As String
-            Return Name & "@" & sketchName
+            Return Name & "@" & SketchName
         End Function
     End Class
 

@@ -56,6 +56,25 @@ Namespace SolidWorks.Interop.sldworks
             Return prefix & (n + 1)
         End Function
 
+        ''' <summary>Keeps NextName from giving a loaded name again.</summary>
+        Friend Sub NoteName(name As String)
+            Dim digits = name.Length
+            Do While digits > 0 AndAlso Char.IsDigit(name(digits - 1))
+                digits -= 1
+            Loop
+            If digits = name.Length Then Return
+            Dim prefix = name.Substring(0, digits), n = CInt(name.Substring(digits)), known As Integer
+            counters.TryGetValue(prefix, known)
+            counters(prefix) = Math.Max(known, n)
+        End Sub
+
+        ''' <summary>Saves the document in the stand-in's own file format under that name.</summary>
+        Public Function SaveAs3(NewName As String, SaveAsVersion As Integer, Options As Integer) As Integer
+            DocumentFile.Save(Me, NewName)
+            PathName = NewName
+            Return 0
+        End Function
+
         Friend Sub AddFeature(feature As Feature)
             feature.Doc = Me
             Features.Add(feature)

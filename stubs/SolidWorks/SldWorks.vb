@@ -15,6 +15,9 @@ Namespace SolidWorks.Interop.sldworks
             {swUserPreferenceStringValue_e.swDefaultTemplateDrawing, "templates\Drawing.drwdot"}}
         Private ReadOnly counters As New Dictionary(Of String, Integer)
         Private ReadOnly statusFrame As New Frame
+        Private callbacks As Object
+        ''' <summary>The menus and items added by the add-in, for each document type.</summary>
+        Public ReadOnly Menus As New List(Of MenuEntry)
 
         Public Property Visible As Boolean
 
@@ -116,11 +119,16 @@ Namespace SolidWorks.Interop.sldworks
             RaiseEvent DocumentsChanged()
         End Sub
 
+        ''' <summary>An open document is returned as it is; otherwise the file is read in the stand-in's format.</summary>
         Public Function OpenDoc3(FileName As String, Type As Integer, [ReadOnly] As Boolean, ViewOnly As Boolean, RapidDraft As Boolean, Silent As Boolean, ByRef Errors As Integer) As Object
             Dim doc As ModelDoc2 = GetOpenDocumentByName(FileName)
             If doc Is Nothing Then
-                Errors = 2
-                Return Nothing
+                doc = DocumentFile.Load(Me, FileName)
+                If doc Is Nothing Then
+                    Errors = 2
+                    Return Nothing
+                End If
+                Documents.Add(doc)
             End If
             activeDocument = doc
             RaiseEvent DocumentsChanged()
@@ -133,6 +141,43 @@ Namespace SolidWorks.Interop.sldworks
         Public Function GetMathUtility() As MathUtility
             Return New MathUtility
         End Function
+
+        Public Function SetAddinCallbackInfo(ModuleHandle As Long, AddinCallbacks As Object, Cookie As Integer) As Boolean
+            callbacks = AddinCallbacks
+            Return True
+        End Function
+
+        ''' <summary>Adds a menu ("Menu" or "Submenu@Menu") once per document type.</summary>
+        Public Function AddMenu(DocumentType As Integer, Menu As String, Position As Integer) As Integer
+            Dim index = Menus.FindIndex(Function(m) m.DocumentType = DocumentType And m.Path = Menu)
+            If index >= 0 Then Return index
+            Menus.Add(New MenuEntry With {.DocumentType = DocumentType, .Path = Menu})
+            Return Menus.Count - 1
+        End Function
+
+        ''' <summary>Adds an item "Text@Menu" whose callback and update method the add-in names.</summary>
+        Public Function AddMenuItem2(DocumentType As Integer, Cookie As Integer, MenuItem As String, Position As Integer, MenuCallback As String, MenuEnableMethod As String, HintString As String) As Boolean
+            Menus.Add(New MenuEntry With {.DocumentType = DocumentType, .Path = MenuItem, .Callback = MenuCallback, .Update = MenuEnableMethod})
+            Return True
+        End Function
+
+        ''' <summary>Removes the menu with everything in it from one document type.</summary>
+        Public Function RemoveMenu(DocType As Integer, MenuItemString As String, CallbackFcnAndModule As String) As Boolean
+            Return Menus.RemoveAll(Function(m) m.DocumentType = DocType And (m.Path = MenuItemString Or m.Path.EndsWith("@" & MenuItemString))) > 0
+        End Function
+
+        ''' <summary>What SolidWorks does for a menu item: calls the add-in's method of that name.</summary>
+        Public Function RunCallback(name As String) As Object
+            Return CallByName(callbacks, name, CallType.Method)
+        End Function
+    End Class
+
+    ''' <summary>A menu (no callback) or menu item of the add-in; Path is "Text@Menu@...".</summary>
+    Public Class MenuEntry
+        Public DocumentType As Integer
+        Public Path As String
+        Public Callback As String
+        Public Update As String
     End Class
 
     ''' <summary>The main window's frame; the add-in writes prompts to its status bar.</summary>
