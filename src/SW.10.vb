@@ -81,6 +81,7 @@ Partial Module SW
         ' routine before anything is built.
         If swModelView.UpAxisFlyout <> 0 Then
             MsgBox(lang.getText("msg_wrong_axis_orientation"), , msgboxHeadline)
+            Setpreftoggle()
             Exit Sub
 
         End If

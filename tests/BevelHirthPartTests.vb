@@ -81,6 +81,20 @@ Public Class BevelHirthPartTests
     End Sub
 
     <Fact>
+    Public Sub HirthOnAZUpPartStopsAndRestoresThePreferences()
+        Dim app = TestEnvironment.Start()
+        Dim part As ModelDoc2 = app.NewDocument(app.GetUserPreferenceStringValue(8), 0, 0, 0)
+        part.ActiveView.UpAxisFlyout = 1
+        app.SetUserPreferenceToggle(75, True)
+        calcfile = DataFile("Hirth.xml")
+        hirth = New ClHirth
+        Assert.True(data.PartDataFile("Hirth", 0, "---"))
+        Assert.Equal({lang.getText("msg_wrong_axis_orientation")}, Answering(DialogResult.OK, Sub() SW.SwHirth()))
+        Assert.True(app.GetUserPreferenceToggle(75))
+        Assert.Empty(FeaturesOfType(part, "Revolution"))
+    End Sub
+
+    <Fact>
     Public Sub CrossingFlankLinesAreRefused()
         Dim app = TestEnvironment.Start()
         ' The right main cutting edge of the last profile swings over to the left flank.
