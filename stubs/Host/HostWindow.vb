@@ -85,8 +85,8 @@ Public Class HostWindow
             For Each d In app.Documents
                 documentList.Items.Add(d.GetTitle())
             Next
-            If doc IsNot Nothing Then documentList.SelectedItem = doc.GetTitle()
             shownDocument = doc
+            If doc IsNot Nothing Then documentList.SelectedItem = doc.GetTitle()
         End If
         FillTree(doc)
         statusLabel.Text = app.Frame().StatusBarText
