@@ -81,12 +81,13 @@ Public Class HostWindow
         Dim menuType = If(doc Is Nothing, swDocumentTypes_e.swDocNONE, doc.GetType())
         If menuType <> shownMenuType Or mainMenu.Items.Count = 0 Then BuildMenus(menuType)
         If doc IsNot shownDocument Or documentList.Items.Count <> app.Documents.Count Then
+            ' Set first: choosing the item below activates the document again, which calls back here.
+            shownDocument = doc
             documentList.Items.Clear()
             For Each d In app.Documents
                 documentList.Items.Add(d.GetTitle())
             Next
             If doc IsNot Nothing Then documentList.SelectedItem = doc.GetTitle()
-            shownDocument = doc
         End If
         FillTree(doc)
         statusLabel.Text = app.Frame().StatusBarText
