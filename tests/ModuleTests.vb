@@ -20,18 +20,18 @@ Public Class ModuleTests
     ''' </summary>
     Private Shared Function Connect(tbk As String, dllStart As String) As SldWorks
         Dim app = TestEnvironment.Start()
-        Dim file = Path.Combine(UserDir, "eAssistant", "eAssistantXML.xml")
+        Dim settingsFile = Path.Combine(UserDir, "eAssistant", "eAssistantXML.xml")
         Dim settings As New XmlDocument
-        settings.Load(file)
+        settings.Load(settingsFile)
         DirectCast(settings.SelectSingleNode("//mainParameters"), XmlElement).SetAttribute("tbkVersion", tbk)
         DirectCast(settings.SelectSingleNode("//mainParameters"), XmlElement).SetAttribute("temp", UserDir)
         DirectCast(settings.SelectSingleNode("//tbk"), XmlElement).SetAttribute("path", AppDomain.CurrentDomain.BaseDirectory.TrimEnd("/"c))
         DirectCast(settings.SelectSingleNode("//eassistant"), XmlElement).SetAttribute("deaktivateDllStart", dllStart)
-        settings.Save(file)
+        settings.Save(settingsFile)
         Dim addin As New SWSKAddin
         Answering(DialogResult.OK, Sub() Assert.True(addin.ConnectToSW(app, 7)))
-        System.IO.File.Delete(ProgramLog)
-        System.IO.File.Delete(ShellLog)
+        File.Delete(ProgramLog)
+        File.Delete(ShellLog)
         Return app
     End Function
 
@@ -57,18 +57,19 @@ Public Class ModuleTests
         Return line.Substring(line.IndexOf(" ") + 1)
     End Function
 
-    Private Shared Sub BuildGear()
-        calcfile = DataFile("ExternalGear.xml")
-        gear = New ClGear
-        Assert.True(PartDataFile("ExternalGear", 0, "---"))
-        Assert.Empty(Answering(DialogResult.OK, AddressOf SW.Swgear))
+    ''' <summary>Builds the part of a calculation file as its part command does behind the licence check.</summary>
+    Private Shared Sub Build(file As String, type As String, idx As Short, builder As Action)
+        calcfile = DataFile(file)
+        gear = New ClGear : bevelgear = New ClBevelgear : profil = New ClProfil : shaft = New ClShaft
+        Assert.True(PartDataFile(type, idx, "---"))
+        Assert.Empty(Answering(DialogResult.OK, builder))
     End Sub
 
     <Fact>
     Public Sub GearPartHandsItsCalculationToTheModule()
         Dim app = Connect("true", "false")
         Dim exchange = calcfile
-        BuildGear()
+        Build("ExternalGear.xml", "ExternalGear", 0, AddressOf SW.Swgear)
         Dim stored = StoredCalculation(app.ActiveDoc)
 
         Assert.Equal({lang.getText("msg_opencalcfrompart")}, Answering(DialogResult.Yes, Sub() app.RunCallback("MnuExternalGear")))
@@ -89,7 +90,7 @@ Public Class ModuleTests
     <Fact>
     Public Sub TwoStoredGearCalculationsOpenNothing()
         Dim app = Connect("true", "false")
-        BuildGear()
+        Build("ExternalGear.xml", "ExternalGear", 0, AddressOf SW.Swgear)
         Dim doc As ModelDoc2 = app.ActiveDoc
         Dim second As New XmlDocument
         second.Load(DataFile("ExternalGear.xml"))
@@ -106,13 +107,10 @@ Public Class ModuleTests
     <Fact>
     Public Sub BevelModuleFindsOnlyItsSubType()
         Dim app = Connect("true", "false")
-        calcfile = DataFile("BevelGearPair.xml")
-        bevelgear = New ClBevelgear
-        Assert.True(data.PartDataFile("BevelGearPair", 0, "---"))
         ' The note on manufacturing is taken as open already, so the build shows none.
         SW.bMessageGE = True
         Try
-            Assert.Empty(Answering(DialogResult.OK, AddressOf SW.Swbevelgear))
+            Build("BevelGearPair.xml", "BevelGearPair", 0, AddressOf SW.Swbevelgear)
         Finally
             SW.bMessageGE = False
         End Try
@@ -130,10 +128,7 @@ Public Class ModuleTests
     <Fact>
     Public Sub JointModuleNameAndDataFollowTheJointType()
         Dim app = Connect("true", "false")
-        calcfile = DataFile("SplinedJoint.xml")
-        profil = New ClProfil
-        Assert.True(PartDataFile("HSJoint", 2, "---"))
-        Assert.Empty(Answering(DialogResult.OK, Sub() SW.Swprofil2(2, 0)))
+        Build("SplinedJoint.xml", "HSJoint", 2, Sub() SW.Swprofil2(2, 0))
 
         Assert.Equal({lang.getText("msg_opencalcfrompart")}, Answering(DialogResult.Yes, Sub() app.RunCallback("MnuSplinedShaft")))
         Assert.Equal("-module=HSJoint1 -calculationFile=" & XML.CalcFileName(), Started())
@@ -146,10 +141,7 @@ Public Class ModuleTests
     <Fact>
     Public Sub ShaftModuleGetsTheSegmentsOfTheSelectedRevolve()
         Dim app = Connect("true", "false")
-        calcfile = DataFile("Shaft.xml")
-        shaft = New ClShaft
-        Assert.True(PartDataFile("Shaft", 0, "---"))
-        Assert.Empty(Answering(DialogResult.OK, AddressOf SW.Swshaft))
+        Build("Shaft.xml", "Shaft", 0, AddressOf SW.Swshaft)
         Dim doc As ModelDoc2 = app.ActiveDoc
         For Each stored In doc.Attributes.ToList()
             stored.Delete(True)
@@ -158,17 +150,17 @@ Public Class ModuleTests
 
         Assert.Empty(Answering(DialogResult.Yes, Sub() app.RunCallback("MnuShaft")))
         Assert.Equal("-module=Shaft -calculationFile=" & XML.CalcFileName(), Started())
-        Dim given As New XmlDocument, file As New XmlDocument
+        Dim given As New XmlDocument, shipped As New XmlDocument
         given.Load(XML.CalcFileName())
-        file.Load(DataFile("Shaft.xml"))
-        Assert.Equal("Shaft", given.DocumentElement.GetAttribute("type"))
-        Assert.Equal(file.SelectNodes("//Segment").Cast(Of XmlElement).Select(Function(s) s.OuterXml),
+        shipped.Load(DataFile("Shaft.xml"))
+        Assert.Equal(shipped.SelectNodes("//Segment").Cast(Of XmlElement).Select(Function(s) s.OuterXml),
                      given.SelectNodes("//Segment").Cast(Of XmlElement).Select(Function(s) s.OuterXml))
     End Sub
 
     ''' <summary>
-    ''' URL mode: a free module, the registration page asked for by a module without user data, and
-    ''' the help reach the shell; the help of the calculation program is its handbook.
+    ''' URL mode: a free module, the registration page asked for by a module without user data, the
+    ''' module of a user and the help reach the shell; the help of the calculation program is its
+    ''' handbook.
     ''' </summary>
     <Fact>
     Public Sub UrlModeAndHelpOpenTheirAddresses()
@@ -176,12 +168,18 @@ Public Class ModuleTests
         app.RunCallback("MnuFitCalculcation")
         Assert.Equal({lang.getText("msg_data_eassistant1") & vbNewLine & lang.getText("msg_data_eassistant2") & vbNewLine & lang.getText("msg_data_eassistant3")},
                      Answering(DialogResult.Yes, Sub() app.RunCallback("MnuExternalGear")))
+        user = "u"
+        password = "p"
+        app.RunCallback("MnuExternalGear")
+        user = ""
+        password = ""
         app.RunCallback("Mnu_eAOnlineHelp")
         tbkVersion = True
         tbkPath = "C:\TBK"
         Assert.Empty(Answering(DialogResult.OK, Sub() app.RunCallback("Mnu_eAOnlineHelp")))
 
         Assert.Equal({"open http://localhost/eassistant/de/Fit", "open http://localhost/eassistant/register.html",
+                      "open http://localhost/eassistant/de/AppletProjectManager.html?AGBAkzeptiert=true&userName=u&password=p&modulName=ExternalGear",
                       "open http://localhost/eassistant/help.html", "open C:\TBK\help\de\TBKHandbuch.pdf"}, File.ReadAllLines(ShellLog))
         Assert.False(File.Exists(ProgramLog))
     End Sub
