@@ -18,7 +18,7 @@ Public Class ModuleTests
     ''' The add-in connected with these settings of mainParameters and eassistant, the tbk path naming
     ''' the stand-in's folder and the exchange file in the test's user folder.
     ''' </summary>
-    Private Shared Function Connect(tbk As String, dllStart As String) As SldWorks
+    Private Shared Function Connect(tbk As String, dllStart As String, Optional ByRef shown As List(Of String) = Nothing) As SldWorks
         Dim app = TestEnvironment.Start()
         Dim settingsFile = Path.Combine(UserDir, "eAssistant", "eAssistantXML.xml")
         Dim settings As New XmlDocument
@@ -29,7 +29,7 @@ Public Class ModuleTests
         DirectCast(settings.SelectSingleNode("//eassistant"), XmlElement).SetAttribute("deaktivateDllStart", dllStart)
         settings.Save(settingsFile)
         Dim addin As New SWSKAddin
-        Answering(DialogResult.OK, Sub() Assert.True(addin.ConnectToSW(app, 7)))
+        shown = Answering(DialogResult.OK, Sub() Assert.True(addin.ConnectToSW(app, 7)))
         File.Delete(ProgramLog)
         File.Delete(ShellLog)
         Return app
@@ -155,6 +155,41 @@ Public Class ModuleTests
         shipped.Load(DataFile("Shaft.xml"))
         Assert.Equal(shipped.SelectNodes("//Segment").Cast(Of XmlElement).Select(Function(s) s.OuterXml),
                      given.SelectNodes("//Segment").Cast(Of XmlElement).Select(Function(s) s.OuterXml))
+    End Sub
+
+    ''' <summary>
+    ''' Bridge mode (the default): with JAVA_HOME on the stand-in Java runtime the start finds Java, and
+    ''' a module command hands the part's stored calculation to the stand-in bridge once the module has
+    ''' started.
+    ''' </summary>
+    <Fact>
+    Public Sub BridgeModeHandsTheStoredCalculationToTheStartedModule()
+        Dim bridgeLog = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "TBKConnect64.log")
+        Environment.SetEnvironmentVariable("JAVA_HOME", Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "java"))
+        Try
+            Dim shown As List(Of String) = Nothing
+            Dim app = Connect("false", "false", shown)
+            Assert.Empty(shown)
+            user = "u"
+            password = "p"
+            Build("ExternalGear.xml", "ExternalGear", 0, AddressOf SW.Swgear)
+            Dim stored = StoredCalculation(app.ActiveDoc)
+            File.Delete(bridgeLog)
+
+            Assert.Equal({lang.getText("msg_opencalcfrompart")}, Answering(DialogResult.Yes, Sub() app.RunCallback("MnuExternalGear")))
+            Dim deadline = DateTime.Now.AddSeconds(30)
+            Do Until (File.Exists(bridgeLog) AndAlso File.ReadAllText(bridgeLog).Contains("calculationData")) Or DateTime.Now > deadline
+                Application.DoEvents()
+                Threading.Thread.Sleep(20)
+            Loop
+            Dim lines = File.ReadAllLines(bridgeLog)
+            Assert.Contains("startModule ExternalGear", lines)
+            Assert.Contains("calculationData " & stored, lines)
+        Finally
+            Environment.SetEnvironmentVariable("JAVA_HOME", Nothing)
+            user = ""
+            password = ""
+        End Try
     End Sub
 
     ''' <summary>
