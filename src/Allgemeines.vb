@@ -193,6 +193,7 @@ Module Allgemeines
         lang = New language()
         Dim CSV As String = My.Application.Info.DirectoryPath & "\" & LANGFile
         lang.Init(CSV, langtype)
+        readErrorText = lang.getText("err_readfile")
     End Function
 
     ''' <summary>

@@ -186,7 +186,8 @@ Err_:
                 swModel.ForceRebuild3(True)
             End If
         Catch ex As Exception
-            ' Restores the preferences only when an exception is raised.
+        Finally
+            ' Restores the preferences on every way out, Cancel in the template dialog included.
             Setpreftoggle()
         End Try
 

@@ -424,16 +424,16 @@ Partial Module SW
                             If x1 <= x2 Then
                                 segment(0) = Round((x2 - x1) * 1000, 4)
                                 segment(1) = j
-                                segment(2) = Round(myPoints3Dlist.Item(i)(0).y * 2000, 4)
-                                segment(3) = Round(myPoints3Dlist.Item(i)(1).y * 2000, 4)
+                                segment(2) = Abs(Round((myPoints3Dlist.Item(i)(0).y - axisY1) * 2000, 4))
+                                segment(3) = Abs(Round((myPoints3Dlist.Item(i)(1).y - axisY1) * 2000, 4))
                                 ' Advance dia_min to the right end of this bore line, so the next
                                 ' gap is measured from here.
                                 dia_min = x2
                             Else
                                 segment(0) = Round((x1 - x2) * 1000, 4)
                                 segment(1) = j
-                                segment(2) = Round(myPoints3Dlist.Item(i)(1).y * 2000, 4)
-                                segment(3) = Round(myPoints3Dlist.Item(i)(0).y * 2000, 4)
+                                segment(2) = Abs(Round((myPoints3Dlist.Item(i)(1).y - axisY1) * 2000, 4))
+                                segment(3) = Abs(Round((myPoints3Dlist.Item(i)(0).y - axisY1) * 2000, 4))
                                 dia_min = x1
                             End If
 

@@ -1092,6 +1092,7 @@ DATUM_OK:
         Exit Function
 READ_ERROR:
         MsgBox(readErrorText, , msgboxHeadline)
+        fileError = True
         Exit Function
     End Function
 

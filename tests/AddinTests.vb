@@ -75,4 +75,12 @@ Public Class AddinTests
         Assert.Equal({lang.getText("txt_lizenz_ungueltig") & vbCrLf & lang.getText("txt_lizenz_support")}, shown)
         Assert.Empty(app.Documents)
     End Sub
+
+    <Fact>
+    Public Sub ReadErrorFollowsTheLanguageSwitch()
+        Dim app = Connect(New SWSKAddin)
+        app.RunCallback("SetLanguageE")
+        calcfile = Path.Combine(UserDir, "missing.xml")
+        Assert.Contains("The calculation file could not be read.", Answering(DialogResult.OK, Sub() app.RunCallback("MnuPartShaft")))
+    End Sub
 End Class

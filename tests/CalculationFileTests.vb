@@ -1,6 +1,7 @@
 Imports System.IO
 Imports System.Xml
 Imports SyroTec
+Imports SyroTec.SWSKAddin
 Imports Xunit
 
 Public Class CalculationFileTests
@@ -92,5 +93,23 @@ Public Class CalculationFileTests
         Dim shown = Answering(DialogResult.OK, Sub() Assert.False(XML.Checksum("Shaft")))
         Assert.Single(shown)
         Assert.True(fileError)
+    End Sub
+
+    ''' <summary>An unreadable calculation file is reported once: as a read error, not as an invalid licence too.</summary>
+    <Fact>
+    Public Sub PartCommandReportsAnUnreadableFileOnce()
+        TestEnvironment.Start()
+        calcfile = Path.Combine(UserDir, "missing.xml")
+        Assert.Equal({readErrorText}, Answering(DialogResult.OK, Sub() Call New SWSKAddin().MnuPartShaft()))
+    End Sub
+
+    ''' <summary>A planetary train whose licence check fails gets the licence message, as the other gear trains do.</summary>
+    <Fact>
+    Public Sub PlanetaryTrainWithoutValidLicenceGetsTheLicenceMessage()
+        TestEnvironment.Start()
+        calcfile = Path.Combine(UserDir, "PlanetaryGearTrain.xml")
+        File.WriteAllText(calcfile, "<Calculation type=""PlanetaryGearTrain""><userInfo datum=""01.12.2026 - 10:15"" id=""1"" /></Calculation>")
+        Assert.Equal({lang.getText("txt_lizenz_ungueltig") & vbNewLine & lang.getText("txt_lizenz_support")},
+                     Answering(DialogResult.OK, Sub() Call New SWSKAddin().MnuPartSpurgear3()))
     End Sub
 End Class

@@ -141,4 +141,16 @@ Public Class ManufacturingDataTests
         Assert.Equal(2, drawing.Tables.Count)
         Assert.Equal({"z", "24", ""}, Row(drawing.Tables(1), "tbl_teethCount"))
     End Sub
+
+    <Fact>
+    Public Sub TableCommandRestoresTheUsersPreferences()
+        Dim drawing = DrawingOfPart("Hirth", AddressOf SW.SwHirth)
+        drawing.Views(0).Select2(False, 0)
+        For Each toggle In {10, 75, 11, 477}
+            SW.SWApp.SetUserPreferenceToggle(toggle, True)
+        Next
+        Assert.Empty(AsUser(Sub() SW.SWApp.RunCallback("mnuprodatHirthAnsicht1")))
+        Assert.Single(drawing.Tables)
+        Assert.All({10, 75, 11, 477}, Sub(toggle) Assert.True(SW.SWApp.GetUserPreferenceToggle(toggle)))
+    End Sub
 End Class

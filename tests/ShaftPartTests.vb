@@ -86,4 +86,23 @@ Public Class ShaftPartTests
 
         AssertCalculationComesBack(doc, "HollowShaft.xml", revolve, cut)
     End Sub
+
+    ''' <summary>ImportShaft measures the bore from the revolve's axis, as it measures the outer contour.</summary>
+    <Fact>
+    Public Sub BoreIsImportedFromAnAxisOffTheSketchOrigin()
+        Dim doc = Build("HollowShaft.xml")
+        For Each sketch As Sketch In FeaturesOfType(doc, "ProfileFeature")
+            For Each segment In sketch.Segments
+                segment.GetStartPoint2().Y += 0.015
+                segment.GetEndPoint2().Y += 0.015
+            Next
+        Next
+        doc.ClearSelection2(True)
+        FeaturesOfType(doc, "Revolution")(0).Select2(True, 0)
+        FeaturesOfType(doc, "RevCut")(0).Select2(True, 0)
+        Dim file As New XmlDocument, imported As New XmlDocument
+        file.Load(DataFile("HollowShaft.xml"))
+        imported.LoadXml(SW.ImportShaft())
+        Assert.Equal(Segments(file), Segments(imported))
+    End Sub
 End Class

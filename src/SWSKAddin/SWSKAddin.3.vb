@@ -107,6 +107,10 @@ Partial Public Class SWSKAddin
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
+            Else
+                If fileError = False Then
+                    MsgBox(lang.getText("txt_lizenz_ungueltig") & vbNewLine & lang.getText("txt_lizenz_support"), , msgboxHeadline)
+                End If
             End If
         ElseIf calculationtype.Equals("GearTrain3") Then
             If XML.Checksum("GearTrain3") = True Then

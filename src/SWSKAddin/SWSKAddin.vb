@@ -137,7 +137,6 @@ Partial Public Class SWSKAddin
         Else
             msgboxHeadline = lang.getText("title_SK")
         End If
-        readErrorText = lang.getText("err_readfile")
         calcfile = XML.CalcFileName()
 
         InitJava()
