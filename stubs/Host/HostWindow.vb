@@ -27,7 +27,7 @@ Public Class HostWindow
     Private ReadOnly app As New SldWorks
     Private ReadOnly addin As SwAddin
     Private ReadOnly mainMenu As New MenuStrip
-    Private ReadOnly documentList As New ToolStripComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200}
+    Private documentList As ToolStripComboBox
     Private ReadOnly tree As New TreeView With {.Dock = DockStyle.Left, .Width = 280, .HideSelection = False}
     Private ReadOnly sheet As New PictureBox With {.Dock = DockStyle.Fill, .BackColor = Color.White}
     Private ReadOnly statusLabel As New ToolStripStatusLabel
@@ -47,7 +47,6 @@ Public Class HostWindow
         MainMenuStrip = mainMenu
         Dim addinType = Assembly.LoadFrom(addinPath).GetTypes().First(Function(t) GetType(SwAddin).IsAssignableFrom(t) And t.IsClass)
         addin = DirectCast(Activator.CreateInstance(addinType), SwAddin)
-        AddHandler documentList.SelectedIndexChanged, Sub() If documentList.SelectedIndex >= 0 Then app.ActivateDoc2(documentList.Text, True, 0)
         AddHandler tree.NodeMouseClick, AddressOf SelectNode
         AddHandler sheet.MouseClick, AddressOf ClickSheet
         AddHandler sheet.Paint, AddressOf PaintSheet
@@ -87,7 +86,7 @@ Public Class HostWindow
             For Each d In app.Documents
                 documentList.Items.Add(d.GetTitle())
             Next
-            If doc IsNot Nothing Then documentList.SelectedItem = doc.GetTitle()
+            documentList.SelectedIndex = app.Documents.IndexOf(doc)
         End If
         FillTree(doc)
         statusLabel.Text = app.Frame().StatusBarText
@@ -97,6 +96,9 @@ Public Class HostWindow
     Private Sub BuildMenus(menuType As Integer)
         shownMenuType = menuType
         mainMenu.Items.Clear()
+        ' A new box each time: the cleared menu strip leaves the old one blank and closed.
+        documentList = New ToolStripComboBox With {.DropDownStyle = ComboBoxStyle.DropDownList, .Width = 200}
+        AddHandler documentList.SelectedIndexChanged, AddressOf ChooseDocument
         Dim file As New ToolStripMenuItem("File")
         file.DropDownItems.Add("New Part", Nothing, Sub() app.NewDocument(app.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart), 0, 0, 0))
         file.DropDownItems.Add("New Drawing", Nothing, Sub() app.NewDocument(app.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplateDrawing), 0, 0, 0))
@@ -131,13 +133,21 @@ Public Class HostWindow
         Next
     End Sub
 
+    ''' <summary>Activates the chosen document; by its path where it has one, as titles may repeat.</summary>
+    Private Sub ChooseDocument(sender As Object, e As EventArgs)
+        If documentList.SelectedIndex < 0 Then Return
+        Dim d = app.Documents(documentList.SelectedIndex)
+        app.ActivateDoc2(If(d.GetPathName() <> "", d.GetPathName(), d.GetTitle()), True, 0)
+    End Sub
+
     Private Function MenuItemFor(entry As MenuEntry, text As String) As ToolStripItem
         If text = "" Then Return New ToolStripSeparator With {.Tag = entry}
         Dim item As New ToolStripMenuItem(text) With {.Tag = entry}
-        AddHandler item.Click, Sub()
-                                   app.RunCallback(entry.Callback)
-                                   ShowState()
-                               End Sub
+        ' As in SolidWorks, the callback runs once the menu has closed.
+        AddHandler item.Click, Sub() BeginInvoke(New Action(Sub()
+                                                                app.RunCallback(entry.Callback)
+                                                                ShowState()
+                                                            End Sub))
         Return item
     End Function
 
