@@ -97,12 +97,6 @@ Public Class ShaftPartTests
                 segment.GetEndPoint2().Y += 0.015
             Next
         Next
-        doc.ClearSelection2(True)
-        FeaturesOfType(doc, "Revolution")(0).Select2(True, 0)
-        FeaturesOfType(doc, "RevCut")(0).Select2(True, 0)
-        Dim file As New XmlDocument, imported As New XmlDocument
-        file.Load(DataFile("HollowShaft.xml"))
-        imported.LoadXml(SW.ImportShaft())
-        Assert.Equal(Segments(file), Segments(imported))
+        AssertCalculationComesBack(doc, "HollowShaft.xml", FeaturesOfType(doc, "Revolution")(0), FeaturesOfType(doc, "RevCut")(0))
     End Sub
 End Class
