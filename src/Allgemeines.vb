@@ -438,13 +438,14 @@ L0:
     End Function
     Public Function Pause(ByRef Pausenlänge As Double) As Object
         Dim z As Object
-        Dim aktZeit As Double
+        Dim aktZeit As Stopwatch
         z = Nothing
-        aktZeit = DateAndTime.Timer
+        aktZeit = Stopwatch.StartNew()
         ' Pausenlänge is in seconds. DoEvents keeps the add-in's message loop running while
-        ' waiting.
-        Do While DateAndTime.Timer < aktZeit + Pausenlänge
+        ' waiting; the short sleep between keeps the wait from using a whole processor core.
+        Do While aktZeit.Elapsed.TotalSeconds < Pausenlänge
             System.Windows.Forms.Application.DoEvents()
+            System.Threading.Thread.Sleep(10)
         Loop
         Pause = z
     End Function
@@ -526,7 +527,11 @@ L0:
 
         ' The bridge calls run on a worker thread. The loading form is shown only while the bridge
         ' has not yet been created.
-        Await Task.Run(Sub() OpenEassistantModul2(moduleName))
+        Try
+            Await Task.Run(Sub() OpenEassistantModul2(moduleName))
+        Catch ex As Exception
+            MsgBox(lang.getText("err_Modulstart"), MsgBoxStyle.OkOnly, Allgemeines.msgboxHeadline)
+        End Try
         If info.Visible Then
             info.Close()
         End If

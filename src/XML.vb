@@ -29,9 +29,9 @@ Module XML
             On Error Resume Next
             modulname2 = GetInternalModulName(modulname)
             If DatFileName = "" Then
-                callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & user & "&password=" & password & "&modulName=" & modulname2
+                callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & Uri.EscapeDataString(user) & "&password=" & Uri.EscapeDataString(password) & "&modulName=" & Uri.EscapeDataString(modulname2)
             Else
-                callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & user & "&password=" & password & "&modulName=" & modulname2 & "&localFile=" & DatFileName
+                callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & Uri.EscapeDataString(user) & "&password=" & Uri.EscapeDataString(password) & "&modulName=" & Uri.EscapeDataString(modulname2) & "&localFile=" & Uri.EscapeDataString(DatFileName.Replace("\", "/"))
             End If
         End If
 
@@ -151,6 +151,12 @@ Module XML
                 If Not nodeCollection(0) Is Nothing Then
                     user = nodeCollection(0).Attributes.GetNamedItem("username").Value
                     password = nodeCollection(0).Attributes.GetNamedItem("password").Value
+                    ' The password is kept encrypted for the Windows user (DPAPI, Base64); an empty
+                    ' or a plain one written before stays as it is.
+                    Try
+                        password = System.Text.Encoding.UTF8.GetString(ProtectedData.Unprotect(Convert.FromBase64String(password), Nothing, DataProtectionScope.CurrentUser))
+                    Catch ex As Exception
+                    End Try
                 End If
 
                 If tbkVersion = True Then 'TBK
@@ -223,7 +229,7 @@ Module XML
 
             prefs = objINIXML.CreateElement("user")
             prefs.SetAttribute("username", usr)
-            prefs.SetAttribute("password", pw)
+            prefs.SetAttribute("password", Convert.ToBase64String(ProtectedData.Protect(System.Text.Encoding.UTF8.GetBytes(pw), Nothing, DataProtectionScope.CurrentUser)))
             root.AppendChild(prefs)
             objINIXML.Save(System.Environment.GetFolderPath(System.Environment.SpecialFolder.ApplicationData) & "\eAssistant\eAssistantXML.xml")
 

@@ -68,6 +68,16 @@ Public Class AddinTests
     End Sub
 
     <Fact>
+    Public Sub EndeClosesEveryOpenForm()
+        Dim addin As New SWSKAddin
+        Dim app = Connect(addin)
+        app.RunCallback("MnuAbout")
+        app.RunCallback("MnuOptions")
+        addin.Ende()
+        Assert.Empty(Application.OpenForms.OfType(Of Form)().Where(Function(f) TypeOf f Is about Or TypeOf f Is FrmOptions))
+    End Sub
+
+    <Fact>
     Public Sub PartCommandWithoutValidLicenceBuildsNothing()
         Dim app = Connect(New SWSKAddin)
         calcfile = DataFile("ExternalGear.xml")

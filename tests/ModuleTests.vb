@@ -194,17 +194,19 @@ Public Class ModuleTests
 
     ''' <summary>
     ''' URL mode: a free module, the registration page asked for by a module without user data, the
-    ''' module of a user and the help reach the shell; the help of the calculation program is its
-    ''' handbook.
+    ''' module of a user (the password escaped in the address) and the help reach the shell; the help
+    ''' of the calculation program is its handbook. The pause after each address keeps no processor
+    ''' busy.
     ''' </summary>
     <Fact>
     Public Sub UrlModeAndHelpOpenTheirAddresses()
         Dim app = Connect("false", "true")
+        Dim cpu = Process.GetCurrentProcess().TotalProcessorTime
         app.RunCallback("MnuFitCalculcation")
         Assert.Equal({lang.getText("msg_data_eassistant1") & vbNewLine & lang.getText("msg_data_eassistant2") & vbNewLine & lang.getText("msg_data_eassistant3")},
                      Answering(DialogResult.Yes, Sub() app.RunCallback("MnuExternalGear")))
         user = "u"
-        password = "p"
+        password = "p+&q"
         app.RunCallback("MnuExternalGear")
         user = ""
         password = ""
@@ -214,8 +216,9 @@ Public Class ModuleTests
         Assert.Empty(Answering(DialogResult.OK, Sub() app.RunCallback("Mnu_eAOnlineHelp")))
 
         Assert.Equal({"open http://localhost/eassistant/de/Fit", "open http://localhost/eassistant/register.html",
-                      "open http://localhost/eassistant/de/AppletProjectManager.html?AGBAkzeptiert=true&userName=u&password=p&modulName=ExternalGear",
+                      "open http://localhost/eassistant/de/AppletProjectManager.html?AGBAkzeptiert=true&userName=u&password=p%2B%26q&modulName=ExternalGear",
                       "open http://localhost/eassistant/help.html", "open C:\TBK\help\de\TBKHandbuch.pdf"}, File.ReadAllLines(ShellLog))
         Assert.False(File.Exists(ProgramLog))
+        Assert.InRange(Process.GetCurrentProcess().TotalProcessorTime - cpu, TimeSpan.Zero, TimeSpan.FromSeconds(2))
     End Sub
 End Class

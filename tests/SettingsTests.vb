@@ -27,6 +27,21 @@ Public Class SettingsTests
     End Sub
 
     <Fact>
+    Public Sub KeptUserDataHoldsNoPlainPasswordAndIsReadBack()
+        TestEnvironment.Start()
+        Try
+            Assert.True(XML.SetUserData("u", "secret+1", True))
+            Assert.DoesNotContain("secret+1", File.ReadAllText(Path.Combine(UserDir, "eAssistant", "eAssistantXML.xml")))
+            password = ""
+            XML.IniXML()
+            Assert.Equal("secret+1", password)
+        Finally
+            user = ""
+            password = ""
+        End Try
+    End Sub
+
+    <Fact>
     Public Sub LanguageFileGivesTheColumnOfTheLanguageAndTheKeyWhenMissing()
         TestEnvironment.Start()
         InitLang("de")

@@ -318,7 +318,7 @@ Partial Public Class SWSKAddin
 
         Dim frm As Form
 
-        For Each frm In Application.OpenForms
+        For Each frm In Application.OpenForms.Cast(Of Form).ToList()
             frm.Close()
         Next
 
