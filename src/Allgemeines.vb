@@ -194,6 +194,7 @@ Module Allgemeines
         Dim CSV As String = My.Application.Info.DirectoryPath & "\" & LANGFile
         lang.Init(CSV, langtype)
         readErrorText = lang.getText("err_readfile")
+        InitLang = True
     End Function
 
     ''' <summary>
@@ -236,7 +237,7 @@ Module Allgemeines
 
             Dim exeFile As String = tbkPath
 
-            If exeFile.EndsWith("\c") Then
+            If exeFile.EndsWith("\") Then
                 exeFile += "TBK2014.exe"
             Else
                 exeFile += "\TBK2014.exe"

@@ -321,7 +321,7 @@ error_handler:
 
             'Testen, ob es eine XML-Datei vom richtigen Modul ist
             nc = xmlOBJ.GetElementsByTagName("Calculation")
-            If nc IsNot Nothing Then
+            If nc(0) IsNot Nothing AndAlso nc(0).Attributes.GetNamedItem("type") IsNot Nothing Then
                 If calctype = nc(0).Attributes.GetNamedItem("type").Value Then
                     LoadXML = xmlOBJ
                 End If

@@ -24,7 +24,7 @@ Class language
         ' 1) Determine language
         buffer = getProperty("ColumnName")
         If buffer <> "" Then
-            If InStr(buffer, langName) <> -1 Then
+            If InStr(buffer, langName) > 0 Then
                 languageName = langName ' Umstellen auf neu verwendete Sprache / Änderung ID Z# 49135
                 Dim nn As Short
                 ' The column index is the number of semicolons up to where langName starts.

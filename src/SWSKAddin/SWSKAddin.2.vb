@@ -93,7 +93,7 @@ Partial Public Class SWSKAddin
                             Dim props As New Properties
                             Dim sreader As System.IO.StreamReader = New System.IO.StreamReader(deploymentConfig_s)
                             props.Load(sreader)
-                            deploymentPropDir_s = props.GetProperty("deployment.system.config")
+                            deploymentPropDir_s = If(props.GetProperty("deployment.system.config"), "")
                             sreader.Close()
                         Catch ex4 As Exception
                             deploymentPropDir_s = ""
@@ -118,7 +118,7 @@ Partial Public Class SWSKAddin
                         props.Load(sreader)
                         ' Any failure while reading leaves the directory empty. Directory.Exists
                         ' then fails and the default Cache.json under the user profile is used.
-                        processhildir_s = props.GetProperty("ows.jvm.manager.cache.dir").Replace("file\:/", "").Replace("\:", ":")
+                        processhildir_s = If(props.GetProperty("ows.jvm.manager.cache.dir"), "").Replace("file\:/", "").Replace("\:", ":")
                         sreader.Close()
                     Catch ex3 As Exception
                         processhildir_s = ""
@@ -167,7 +167,7 @@ Partial Public Class SWSKAddin
                     End Try
                 End If
 
-                If ini_JevaHome IsNot Nothing Then
+                If ini_JevaHome IsNot Nothing And System.IO.File.Exists(cacheJson_s) Then
                     ini_JevaHome = ini_JevaHome.Replace("file:///", "").Replace("/", "\")
 
                     If ini_JevaHome.EndsWith("\") Then

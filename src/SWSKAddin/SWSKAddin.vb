@@ -185,10 +185,12 @@ Partial Public Class SWSKAddin
     addinkey.SetValue(Nothing, 0)
     addinkey.SetValue("Description", "eAssistant / TBK CAD-PlugIn - SolidWorks")
     addinkey.SetValue("Title", "eAssistant / TBK")
+    addinkey.Close()
 
     keyname = "Software\SolidWorks\AddInsStartup\{" + guid + "}"
     Dim addinkey2 As Microsoft.Win32.RegistryKey = hkcu.CreateSubKey(keyname)
     addinkey2.SetValue(Nothing, 0)
+    addinkey2.Close()
 
   End Sub
 
@@ -203,14 +205,14 @@ Partial Public Class SWSKAddin
     hklm = Microsoft.Win32.Registry.LocalMachine
     hkcu = Microsoft.Win32.Registry.CurrentUser
 
-    ' Both deletes share one Try, so if the machine key is missing or access is denied, the user
-    ' key stays and no error surfaces.
+    ' A missing key is skipped. Both deletes share one Try, so if access to the machine key is
+    ' denied, the user key stays and no error surfaces.
     Try
       Dim keyname As String = "SOFTWARE\SolidWorks\Addins\{" & guid & "}"
-      hklm.DeleteSubKeyTree(keyname)
+      hklm.DeleteSubKeyTree(keyname, False)
 
       keyname = "Software\SolidWorks\AddInsStartup\{" & guid & "}"
-      hkcu.DeleteSubKeyTree(keyname)
+      hkcu.DeleteSubKeyTree(keyname, False)
 
     Catch e As Exception
 
