@@ -31,7 +31,7 @@ Module XML
             If DatFileName = "" Then
                 callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & Uri.EscapeDataString(user) & "&password=" & Uri.EscapeDataString(password) & "&modulName=" & Uri.EscapeDataString(modulname2)
             Else
-                callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & Uri.EscapeDataString(user) & "&password=" & Uri.EscapeDataString(password) & "&modulName=" & Uri.EscapeDataString(modulname2) & "&localFile=" & Uri.EscapeDataString(DatFileName.Replace("\", "/"))
+                callPath = basePath & "AppletProjectManager.html?AGBAkzeptiert=true&userName=" & Uri.EscapeDataString(user) & "&password=" & Uri.EscapeDataString(password) & "&modulName=" & Uri.EscapeDataString(modulname2) & "&localFile=" & Uri.EscapeDataString(DatFileName)
             End If
         End If
 
