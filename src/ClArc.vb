@@ -26,7 +26,7 @@ Class ClArc
         MyClass.New(preArc.endPoint, endPoint, preArc.ccw, New SyroTec.ClLine(preArc.endPoint, preArc.centerPoint))
         ' If the new center is on the other side of the joint from the previous center, the angles
         ' differ and the direction flips. 1.0E-06 is the tolerance for "same angle".
-        If Not (Math.Abs(Me.startPoint.angle(preArc.centerPoint) - Me.startPoint.angle(Me.centerPoint)) < (1.0E-06)) Then
+        If Me.isArcOfCircle AndAlso Not (Math.Abs(Me.startPoint.angle(preArc.centerPoint) - Me.startPoint.angle(Me.centerPoint)) < (1.0E-06)) Then
             Me.ccw = Not ccw
         End If
     End Sub

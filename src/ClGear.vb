@@ -1129,7 +1129,7 @@ Friend Class ClGear
             If Not nodes(0) Is Nothing Then
                 a = XML.GetAttrValuedbl(nodes(0), "a")
                 a_GearRack = XML.GetAttrValuedbl(nodes(0), "a_GearRack")
-                steuerungszeichen3Replacement = iqIndex + 1
+                steuerungszeichen3Replacement = 1
                 childNodes = nodes(0).ChildNodes
                 If Not childNodes(0) Is Nothing Then
                     For ksJ As Integer = 0 To childNodes.Count - 1
@@ -1348,7 +1348,7 @@ Friend Class ClGear
 
             While iqIndex <= searchEnd
 
-                If nodes(iqIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr And nodes(0).HasChildNodes Then
+                If nodes(iqIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr And nodes(iqIndex).HasChildNodes Then
 
                     ' When several CAD elements belong to this gear, a later section of the same
                     ' name replaces an earlier one.

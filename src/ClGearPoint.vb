@@ -58,7 +58,7 @@ Class ClGearPoint
         If distance(point) = 0 Then
             bisectorSide = Nothing
         ElseIf y = point.y Then
-            bisectorSide = New ClLine(mx, 0, 0)
+            bisectorSide = New ClLine(mx, Double.PositiveInfinity, 0)
         ElseIf x = point.x Then
             bisectorSide = New ClLine(0, 0, my)
         Else

@@ -3,8 +3,8 @@ Imports System.Runtime.InteropServices
 
 Namespace SyroTec
 ''' <summary>
-''' A vertical line keeps its X value in y with m = b = 0; other lines use y = 0 with slope m and
-''' intercept b.
+''' A vertical line keeps its X value in y with an infinite m and b = 0; other lines use y = 0 with
+''' slope m and intercept b.
 ''' </summary>
 Friend Class ClLine
     'Linienklasse, um Berechnungen an Linien durchzuführen
@@ -35,6 +35,7 @@ Friend Class ClLine
             'Wenn  P1 und P2 denselben X-Wert haben, ist y=x, wobei x der X-Wert der Punkte ist
             If (p2.xCoord - p1.xCoord) = 0 Then
                 y = p1.xCoord
+                m = Double.PositiveInfinity
             Else
                 'X-, Y- Werte der beiden Punkte in Hilfsvariablen speichern
                 Dim x1, y1, x2, y2 As Double
@@ -164,7 +165,7 @@ Friend Class ClLine
         parallelTo = False
 
         ' b is not compared, so parallel and coincident lines both return True.
-        If line.yVal = Me.y And line.mVal = Me.m Then
+        If line.mVal = Me.m Then
             parallelTo = True
         End If
     End Function
@@ -185,9 +186,8 @@ Friend Class ClLine
         'Annahme: Linie ist nicht parallel zur Y-Achse
         parallelToY = False
 
-        'Linie verläuft parallel zur Y-Achse, wenn m=0 und b=0
-        If Me.m = 0 And Me.b = 0 Then
-            ' A line with y, m and b all 0 passes both parallelToX and parallelToY.
+        'Linie verläuft parallel zur Y-Achse, wenn m unendlich ist
+        If Double.IsInfinity(Me.m) Then
             parallelToY = True
         End If
     End Function

@@ -5,11 +5,10 @@ Namespace SyroTec
     ''' </summary>
     Module IntersectionCheck
 
-        Const STANDARD_TOL As Integer = 0
+        Const STANDARD_TOL As Double = 0.000001
 
         Private Class SegResult
-            ' Note: if you plan to use up to 6 decimal points... it is strongly suggested to set the STANDARD_TOL constant
-            ' to zero
+            ' Note: only a distance below the tolerance counts, so STANDARD_TOL must stay above zero
 
             Public ReadOnly P As Point3D
             Public ReadOnly Q As Point3D
@@ -41,7 +40,7 @@ Namespace SyroTec
         ''' <returns></returns>
         ''' <remarks>STANDARD_TOL precision up to 6 decimal places only consider the coodinates of dimension you are interested
         ''' in. If you only need to search intersection on the XY plane... don't set the Z value to Zeros, otherwise... well
-        ''' note that STANDARD_TOL=0 IF YOU PLAN TO INCREASE THE PRECISION ABOVE 6 DECIMAL POINTS. </remarks>
+        ''' note that only a distance below the tolerance counts, so it must stay above 0. </remarks>
         Public Function SearchIntersection(ByVal vec1 As List(Of Point3D), ByVal vec2 As List(Of Point3D), ByRef tol As Double) As Boolean
             ' A list with fewer than two points forms no segment, so the result stays False.
             SearchIntersection = False
@@ -74,7 +73,7 @@ Namespace SyroTec
         ''' <returns></returns>
         ''' <remarks>STANDARD_TOL precision up to 6 decimal places only consider the coodinates of dimension you are interested
         ''' in. If you only need to search intersection on the XY plane... don't set the Z value to Zeros, otherwise... well
-        ''' note that STANDARD_TOL=0 IF YOU PLAN TO INCREASE THE PRECISION ABOVE 6 DECIMAL POINTS. </remarks>
+        ''' note that only a distance below the tolerance counts, so it must stay above 0. </remarks>
         Public Function SearchIntersection(ByVal vec1 As List(Of Point3D), ByVal vec2 As List(Of Point3D)) As Boolean
             Return SearchIntersection(vec1, vec2, STANDARD_TOL)
         End Function
@@ -106,8 +105,12 @@ Namespace SyroTec
 
             ' compute the line parameters of the two closest points
             If Math.Abs(dd) < 0.000000000001 Then
+                ' Parallel, or a segment of no length: P0 is put onto the second segment and that
+                ' point back onto the first, so overlapping segments give distance 0.
                 sc = 0.0
                 tc = 0.0
+                If c > 0 Then tc = System.Math.Max(0.0, System.Math.Min(1.0, e / c))
+                If a > 0 Then sc = (b * tc - d) / a
             Else
                 ' For (0,0)-(2,0) against (1,-1)-(1,1): a=4, b=0, c=4, d=-2, e=2, dd=16. This
                 ' gives sc=tc=0.5, both points are (1,0), and the distance is 0.

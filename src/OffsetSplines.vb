@@ -31,7 +31,7 @@ Module OffsetSplines
         If wx = 0 Then
             winkelBerechnungRad = 0
         Else
-            winkelBerechnungRad = Asin(point.X / point.y)
+            winkelBerechnungRad = Asin(point.X / Sqrt(point.X * point.X + point.Y * point.Y))
         End If
 
         ' The sign of gear.z decides which way the radial distance to the reference radius is
@@ -439,6 +439,7 @@ Module OffsetSplines
                 spline_length(8) = point_kopf_in(2)
                 skSpline_length(5) = part.CreateSpline(spline_length)
             Else
+                ReDim spline_length(5)
                 'kopf 2
                 point_kopf_in = getPoint(richtungsArray, gear.FL2array(gear.FL2length - 1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
                 spline_length(0) = point_kopf_in(0)

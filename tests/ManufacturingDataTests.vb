@@ -1,3 +1,4 @@
+Imports System.IO
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports SyroTec
@@ -86,6 +87,20 @@ Public Class ManufacturingDataTests
         Assert.Equal({"da", "44", "mm"}, Row(table, "tbl_tipDiameter"))
         Assert.Equal({"", "7", ""}, Row(table, "tbl_quality"))
         Assert.Equal(0.0025, table.GetCellTextFormat(1, 2).CharHeight)
+    End Sub
+
+    <Fact>
+    Public Sub GearRackTableOfAVersion2TemplateFindsTheRacksPairByXPath()
+        Dim app = TestEnvironment.Start()
+        Answering(DialogResult.OK, Sub() Assert.True(New SWSKAddin().ConnectToSW(app, 7)))
+        ' The user's own rack template: one cell, the centre distance of the pair at position %3%.
+        File.Copy(DataFile("GearRackPairTemplate.xml"), Path.Combine(UserDir, "eAssistant", "ManufacturingdataZahnstange.xml"))
+        calcfile = DataFile("GearRack.xml")
+        gear = New ClGear
+        Assert.True(PartDataFile("GearRack", 1, "---"))
+        Assert.Empty(AsUser(Sub() SW.SetProdProperty(4)))
+
+        Assert.Equal("20.5", Assert.Single(DirectCast(app.ActiveDoc, DrawingDoc).Tables).Text(0, 0))
     End Sub
 
     <Fact>
