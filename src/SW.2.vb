@@ -96,7 +96,8 @@ Partial Module SW
         Else
             paramSrc = swSelMgr.GetSelectedObject6(1, -1)
         End If
-        swMisc = paramSrc.GetSpecificFeature()
+        ' Nothing is selected when the attribute could not be made or selected.
+        If Not paramSrc Is Nothing Then swMisc = paramSrc.GetSpecificFeature()
 
 
 

@@ -186,6 +186,7 @@ Err_:
                 swModel.ForceRebuild3(True)
             End If
         Catch ex As Exception
+            MsgBox(Err.Description, , msgboxHeadline)
         Finally
             ' Restores the preferences on every way out, Cancel in the template dialog included.
             Setpreftoggle()

@@ -167,14 +167,14 @@ Partial Module SW
                                     If version <= 1 Then
                                         headlineValue = lang.getText(tableTypeNode.Attributes.GetNamedItem("headline").Value)
                                         If typ = 2 Then headlineValue = headlineValue + ": " + GetTableData("bevelgear_toothTraceName", typ)
-                                        attributes = xnodes(0).Attributes.GetNamedItem("showheadline")
+                                        attributes = tableTypeNode.Attributes.GetNamedItem("showheadline")
                                         If attributes IsNot Nothing Then
                                             showheadline = attributes.Value
                                         Else
                                             showheadline = True
                                         End If
                                         headlineFont = Convert.ToInt32(tableTypeNode.Attributes.GetNamedItem("font").Value)
-                                        attributes = xnodes(0).Attributes.GetNamedItem("headlineHeight")
+                                        attributes = tableTypeNode.Attributes.GetNamedItem("headlineHeight")
                                         If attributes IsNot Nothing Then
                                             ' Lengths in the template are in millimetres and are
                                             ' divided by 1000 because the drawing API works in
@@ -238,7 +238,7 @@ Partial Module SW
                                     ' TABLE must carry a borderwidth attribute. The grid width
                                     ' defaults to 1.
                                     borderwidth = Convert.ToInt32(tableTypeNode.Attributes.GetNamedItem("borderwidth").Value)
-                                    attributes = xnodes(0).Attributes.GetNamedItem("gridwidth")
+                                    attributes = tableTypeNode.Attributes.GetNamedItem("gridwidth")
                                     If attributes IsNot Nothing Then
                                         gridwidth = attributes.Value
                                     Else

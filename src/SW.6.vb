@@ -58,7 +58,7 @@ Partial Module SW
         Else
             aaa = objSelMgr.GetSelectedObject6(1, -1)
         End If
-        FeatureData = aaa.GetSpecificFeature
+        If Not aaa Is Nothing Then FeatureData = aaa.GetSpecificFeature
         ' The XML is written only if the new attribute could be selected; otherwise nothing is
         ' stored.
         If boolstatus Then

@@ -22,6 +22,7 @@ Partial Module SW
         Dim wirbelsketch As Object = Nothing
         Dim Gearaxis As Object = Nothing
         Dim a As Integer
+        Dim tempAxesShown As Boolean = False
 
         Dim planename1 As String = ""
         Dim planename2 As String = ""
@@ -324,6 +325,7 @@ Partial Module SW
 
             ' Settgltempaxis must be paired with Setbacktgltempaxis after the pattern.
             Settgltempaxis(Part)
+            tempAxesShown = True
             Gearaxis = Getaxis(Part, planename1, planename2)
             Part.ClearSelection2(True)
             ' Features to pattern carry mark 4 and the direction axis mark 1, and the pattern call
@@ -352,11 +354,12 @@ Partial Module SW
             Setpreftoggle()
             Part.ClearSelection2(True)
         Catch ex As Exception
-            ' After an error the pattern and data storage are skipped, but the sketch mode and
-            ' preferences are still restored.
+            ' After an error the pattern and data storage are skipped, but the sketch mode,
+            ' preferences and the temporary-axis display are still restored.
             MsgBox("Error: " + Err.Description + ", Errornummer: " & Err.Number, , msgboxHeadline)
             Part.SketchManager.AddToDB = False
             Setpreftoggle()
+            If tempAxesShown Then Setbacktgltempaxis(Part)
         End Try
 
         ' The COM references are released in every path so the add-in holds no API objects after

@@ -124,11 +124,12 @@ Partial Module SW
                         End If
 
                         ' The selection is cleared before the early return, so the drawing is not
-                        ' left with the note selected.
+                        ' left with the note selected; AddToDB is switched off and the objects are
+                        ' released at the end as for a new note.
                         drawing.ClearSelection2(True)
 
-                        'raus aus Funktion
-                        Exit Sub
+                        'zum Ende der Funktion
+                        GoTo NoteDone
                     End If
                 End If
             End If
@@ -195,7 +196,7 @@ Partial Module SW
 
         drawing.ClearSelection2(True)
 
-
+NoteDone:
         If Val(sldwversion) < 16 Then
             drawing.SetAddToDB(False)
         Else
@@ -349,7 +350,8 @@ Partial Module SW
             vPropArr = swSelMgrC.GetSelectedObject6(1, -1)
         End If
 
-        swAttC = vPropArr.GetSpecificFeature
+        ' Nothing is selected when the attribute could not be made or selected.
+        If IsNothing(vPropArr) = False Then swAttC = vPropArr.GetSpecificFeature
 
         If boolstatus Then
             swSelMgrC = SWPart.SelectionManager

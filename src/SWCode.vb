@@ -77,7 +77,7 @@ Partial Module SW
 
         Try
             ' Only part documents are read. Other document types return "---".
-            If swModel IsNot Nothing And swModel.GetType() = swDocumentTypes_e.swDocPART Then
+            If swModel IsNot Nothing AndAlso swModel.GetType() = swDocumentTypes_e.swDocPART Then
 
                 'Get the selected object
                 Selmgr = swModel.SelectionManager
@@ -140,11 +140,12 @@ Partial Module SW
                     axis = swRevFeatData.Axis
                     nr_axesType = swRevFeatData.GetAxisType
 
-                    ' Only a sketch-line axis is handled. Datum axes and edges leave the function
-                    ' with "---".
+                    ' Only a sketch-line axis is handled. Datum axes and edges give "---"; they
+                    ' release the selection access and go on to the release block below.
                     If nr_axesType = swSelectType_e.swSelDATUMAXES Then
                         axisParams = axis.GetSpecificFeature2.GetRefAxisParams()
-                        Exit Function
+                        swRevFeatData.ReleaseSelectionAccess()
+                        Exit Try
 
                     ElseIf nr_axesType = swSelectType_e.swSelSKETCHSEGS Then
                         sketchpoint = axis.GetStartPoint2
@@ -156,7 +157,8 @@ Partial Module SW
                         axisY2 = sketchpoint.Y
 
                     ElseIf nr_axesType = swSelectType_e.swSelEDGES Then
-                        Exit Function
+                        swRevFeatData.ReleaseSelectionAccess()
+                        Exit Try
                     End If
 
                     swRevFeatData.ReleaseSelectionAccess()
@@ -482,9 +484,9 @@ Partial Module SW
                         End If
                     Catch ex As Exception
                         ' Any failure to create, copy or load the template shows a message and
-                        ' returns "---".
+                        ' returns "---" after the release block.
                         MsgBox(lang.getText("err_no_template"), , msgboxHeadline)
-                        Exit Function
+                        GoTo ReleaseObjects
                     End Try
 
                     ' An empty template yields no XML, and the result stays "---".
@@ -551,6 +553,7 @@ Partial Module SW
         End Try
 
         ' The COM references taken above are released here, whether the import succeeded or not.
+ReleaseObjects:
         If swModel IsNot Nothing Then
             ReleaseComObject(swModel)
             swModel = Nothing

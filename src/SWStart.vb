@@ -100,7 +100,7 @@ Partial Module SW
             ' the loops below start at 1.
             count = 1
 
-            If swModel Is Nothing = False And swModel.GetType = swDocumentTypes_e.swDocPART Then
+            If swModel Is Nothing = False AndAlso swModel.GetType = swDocumentTypes_e.swDocPART Then
                 swSelMgr = swModel.SelectionManager()
                 If Val(sldwversion) < 14 Then
                     Try
@@ -233,9 +233,10 @@ Partial Module SW
                                         erg = "---"
                                     End If
                                 Else
-                                    ' From a drawing the single match is loaded without a prompt,
-                                    ' and hstype aside, no subtype filter is applied.
-                                    If FromDrawing = True Then
+                                    ' From a drawing the single match is loaded without a prompt;
+                                    ' a bevel gear pair of another subtype is passed over, as in the
+                                    ' count above.
+                                    If FromDrawing = True And Not (calctype.Equals("BevelGearPair") And herstelldaten = False And InStr(att_param(i), "subType=""" & bevelgearSubtype & """") = 0) Then
                                         erg = att_param(i)
                                         Exit For
                                     Else

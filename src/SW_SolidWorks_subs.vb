@@ -80,9 +80,9 @@ Partial Module SW
                 Case XPathResultType.Number
                     Return xPathNavigator.Evaluate(expression)
                 Case XPathResultType.NodeSet
-                    ' Only the first node of the set is returned.
+                    ' Only the first node of the set is returned; an empty set gives an empty value.
                     Dim nodeIterator As XPathNodeIterator = xPathNavigator.Select(expression)
-                    nodeIterator.MoveNext()
+                    If Not nodeIterator.MoveNext() Then Return ""
                     Return nodeIterator.Current.ToString
                 Case XPathResultType.Boolean
                     If xPathNavigator.Evaluate(expression) Then Return True Else Return False

@@ -376,10 +376,11 @@ Partial Module SW
             swSelMgr = Nothing
         End If
         ' Every created line is followed by a ReDim Preserve, so the last slot of lines is always
-        ' empty; hence the Nothing check.
+        ' empty; hence the Nothing check. Lines also held in inHollowline or swVHLines are the same
+        ' wrappers and are released once, by those loops below.
         If Not lines Is Nothing Then
             For i As Integer = 0 To lines.Length - 1
-                If Not lines(i) Is Nothing Then
+                If Not lines(i) Is Nothing And Array.IndexOf(inHollowline, lines(i)) < 0 And Array.IndexOf(swVHLines, lines(i)) < 0 Then
                     ReleaseComObject(lines(i))
                     lines(i) = Nothing
                 End If

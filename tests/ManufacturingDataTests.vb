@@ -1,3 +1,5 @@
+Imports System.Reflection
+Imports System.Xml
 Imports SolidWorks.Interop.sldworks
 Imports SolidWorks.Interop.swconst
 Imports SyroTec
@@ -152,5 +154,43 @@ Public Class ManufacturingDataTests
         Assert.Empty(AsUser(Sub() SW.SWApp.RunCallback("mnuprodatHirthAnsicht1")))
         Assert.Single(drawing.Tables)
         Assert.All({10, 75, 11, 477}, Sub(toggle) Assert.True(SW.SWApp.GetUserPreferenceToggle(toggle)))
+    End Sub
+
+    ''' <summary>From a drawing, a bevel gear pair of the asked subtype is loaded, though a pair of another subtype comes first.</summary>
+    <Fact>
+    Public Sub BevelPairFromTheViewIsOfTheAskedSubtype()
+        Dim drawing = DrawingOfPart("BevelGearPair", AddressOf SW.Swbevelgear)
+        Dim part As ModelDoc2 = SW.SWApp.GetOpenDocumentByName(drawing.Views(0).GetReferencedModelName())
+        Dim spiral As New XmlDocument
+        spiral.Load(DataFile("BevelGearPair.xml"))
+        spiral.DocumentElement.SetAttribute("subType", "SpiralBevelGearPair")
+        SW.SavedatatoCAD(part, part.Features(part.Features.Count - 1), spiral)
+        drawing.Views(0).Select2(False, 0)
+        Assert.Equal(spiral.OuterXml, SW.LoaddataCAD("BevelGearPair", 0, True, False, "SpiralBevelGearPair"))
+    End Sub
+
+    ''' <summary>An xpath cell whose path finds nothing in the calculation stays empty.</summary>
+    <Fact>
+    Public Sub XPathThatFindsNothingGivesAnEmptyValue()
+        TestEnvironment.Start()
+        calcfile = DataFile("BevelGearPair.xml")
+        bevelgear = New ClBevelgear
+        Assert.True(PartDataFile("BevelGearPair", 0, "---"))
+        SW.InitXPathNavigator(2)
+        Assert.Equal("StraightBevelGearPair", SW.GetValueFromXpath(xPathNavigator, "/Calculation/@subType"))
+        Assert.Equal("", SW.GetValueFromXpath(xPathNavigator, "//Pinion/@noSuchValue"))
+    End Sub
+
+    ''' <summary>A note of a name already on the sheet gets the new text, and the drawing leaves the add-to-database mode.</summary>
+    <Fact>
+    Public Sub NoteOfAnExistingNameIsUpdatedAndAddToDBEnds()
+        Dim app = TestEnvironment.Start()
+        Dim drawing As DrawingDoc = app.NewDocument(app.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplateDrawing), 0, 0, 0)
+        Dim makeNote = GetType(SW).GetMethod("MakeCnote", BindingFlags.NonPublic Or BindingFlags.Static)
+        For Each noteText In {"first", "second"}
+            makeNote.Invoke(Nothing, {drawing, 0.1, 0.1, "eA_note", noteText, False, 0.0, False, False, False, False, "Arial", "0", False})
+            Assert.False(drawing.SketchManager.AddToDB)
+        Next
+        Assert.Equal("second", Assert.Single(drawing.Notes).GetText())
     End Sub
 End Class

@@ -99,4 +99,21 @@ Public Class ShaftPartTests
         Next
         AssertCalculationComesBack(doc, "HollowShaft.xml", FeaturesOfType(doc, "Revolution")(0), FeaturesOfType(doc, "RevCut")(0))
     End Sub
+
+    ''' <summary>
+    ''' A plane of the part bears the name the first attribute would get, so no attribute can be made:
+    ''' each store says so and the shaft is built all the same.
+    ''' </summary>
+    <Fact>
+    Public Sub ShaftIsBuiltWhenItsAttributesCannotBeMade()
+        Dim app = TestEnvironment.Start()
+        Dim doc As ModelDoc2 = app.NewDocument("Part.prtdot", 0, 0, 0)
+        doc.Features.Find(Function(f) f.Name = "Right Plane").Name = "GALBEDOR_eAssistant1"
+        calcfile = DataFile("Shaft.xml")
+        shaft = New ClShaft
+        Assert.True(PartDataFile("Shaft", 0, "---"))
+        Assert.Equal(Enumerable.Repeat(lang.getText("err_Attr_not_defined"), 3), Answering(DialogResult.OK, Sub() SW.Swshaft()))
+        Assert.Single(FeaturesOfType(doc, "Revolution"))
+        Assert.Empty(doc.Attributes)
+    End Sub
 End Class

@@ -216,10 +216,11 @@ Namespace SolidWorks.Interop.sldworks
             Return True
         End Function
 
-        ''' <summary>A new attribute on OwnerObj (or on the document); Nothing when the name is taken.</summary>
+        ''' <summary>A new attribute on OwnerObj (or on the document); Nothing when an attribute or a feature has the name.</summary>
         Public Function CreateInstance5(OwnerDoc As Object, OwnerObj As Object, NameIn As String, Options As Integer, ConfigurationOption As Integer) As Object
             Dim doc As ModelDoc2 = OwnerDoc
             If doc.Attributes.Exists(Function(a) String.Equals(a.Name, NameIn, StringComparison.OrdinalIgnoreCase)) Then Return Nothing
+            If doc.AllFeatures().Exists(Function(f) String.Equals(f.Name, NameIn, StringComparison.OrdinalIgnoreCase)) Then Return Nothing
             Dim owner = TryCast(OwnerObj, Entity)
             Dim attribute As New Attribute(doc, NameIn, Me, owner)
             doc.Attributes.Add(attribute)
