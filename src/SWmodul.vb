@@ -380,7 +380,7 @@ Partial Module SW
         ' wrappers and are released once, by those loops below.
         If Not lines Is Nothing Then
             For i As Integer = 0 To lines.Length - 1
-                If Not lines(i) Is Nothing And Array.IndexOf(inHollowline, lines(i)) < 0 And Array.IndexOf(swVHLines, lines(i)) < 0 Then
+                If Not lines(i) Is Nothing And Array.IndexOf(inHollowline, lines(i)) < 0 And Array.IndexOf(If(swVHLines, {}), lines(i)) < 0 Then
                     ReleaseComObject(lines(i))
                     lines(i) = Nothing
                 End If
