@@ -155,8 +155,8 @@ Friend Class ClBevelgear
             Dim innerNodeList As System.Xml.XmlNodeList
             Dim objUserDefDoc As System.Xml.XmlDocument
             Dim DeepNodeList As System.Xml.XmlNode = Nothing
-            Dim steuerungszeichen0 As Integer
-            Dim steuerungszeichen1 As Integer
+            Dim nodeIndex As Integer
+            Dim childIndex As Integer
 
             ' Document order decides the roles. The first BevelGear fills the _ritzel fields, and
             ' every later one fills the _rad fields, so with more than two the last one wins.
@@ -177,30 +177,30 @@ Friend Class ClBevelgear
                 Me.steuerungszeichen1Replacement = 1
             End If
 
-            For steuerungszeichen0 = 0 To knotenBevelGearList.Count - 1
-                If steuerungszeichen0 = 0 Then
-                    Me.teethCount_ritzel = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "teethCount")
-                    Me.helixAngleDirection_ritzel = XML.GetAttrValue(knotenBevelGearList.Item(steuerungszeichen0), "helixAngleDirection")
-                    Me.comments(0) = XML.GetAttrValue(knotenBevelGearList.Item(steuerungszeichen0), "comment")
+            For nodeIndex = 0 To knotenBevelGearList.Count - 1
+                If nodeIndex = 0 Then
+                    Me.teethCount_ritzel = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "teethCount")
+                    Me.helixAngleDirection_ritzel = XML.GetAttrValue(knotenBevelGearList.Item(nodeIndex), "helixAngleDirection")
+                    Me.comments(0) = XML.GetAttrValue(knotenBevelGearList.Item(nodeIndex), "comment")
                 Else
-                    Me.teethCount_rad = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "teethCount")
-                    Me.helixAngleDirection_rad = XML.GetAttrValue(knotenBevelGearList.Item(steuerungszeichen0), "helixAngleDirection")
-                    Me.comments(1) = XML.GetAttrValue(knotenBevelGearList.Item(steuerungszeichen0), "comment")
+                    Me.teethCount_rad = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "teethCount")
+                    Me.helixAngleDirection_rad = XML.GetAttrValue(knotenBevelGearList.Item(nodeIndex), "helixAngleDirection")
+                    Me.comments(1) = XML.GetAttrValue(knotenBevelGearList.Item(nodeIndex), "comment")
                 End If
-                childNodes = knotenBevelGearList.Item(steuerungszeichen0).ChildNodes
+                childNodes = knotenBevelGearList.Item(nodeIndex).ChildNodes
                 '#####################################################################################################################
                 'dependent results
                 '#####################################################################################################################
-                For steuerungszeichen1 = 0 To childNodes.Count - 1
+                For childIndex = 0 To childNodes.Count - 1
                     ' Result is read here for both gears. The selected gear's Result is read again
                     ' further down for its cones, distances and outerTransverseModule.
-                    If childNodes.Item(steuerungszeichen1).Name = "Result" Then
-                        grandchildNodes = childNodes.Item(steuerungszeichen1).ChildNodes
+                    If childNodes.Item(childIndex).Name = "Result" Then
+                        grandchildNodes = childNodes.Item(childIndex).ChildNodes
                         For i = 0 To grandchildNodes.Count - 1
                             'pitch diameter
 
                             If grandchildNodes.Item(i).Name = "PitchDiameter" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.pitchDiameter_mean_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "mean")
                                     Me.pitchDiameter_outer_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "outer")
                                 Else
@@ -210,7 +210,7 @@ Friend Class ClBevelgear
                             End If
                             'wholeDepth
                             If grandchildNodes.Item(i).Name = "WholeDepth" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.wholeDepth_mean_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "mean")
                                     Me.wholeDepth_outer_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "outer")
                                     Me.wholeDepth_inner_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "inner")
@@ -222,7 +222,7 @@ Friend Class ClBevelgear
                             End If
                             'addendum
                             If grandchildNodes.Item(i).Name = "Addendum" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.addendum_mean_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "mean")
                                     Me.addendum_outer_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "outer")
                                     Me.addendum_inner_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "inner")
@@ -234,7 +234,7 @@ Friend Class ClBevelgear
                             End If
                             'dedendum
                             If grandchildNodes.Item(i).Name = "Dedendum" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.dedendum_mean_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "mean")
                                     Me.dedendum_outer_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "outer")
                                     Me.dedendum_inner_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "inner")
@@ -246,7 +246,7 @@ Friend Class ClBevelgear
                             End If
                             'circularToothThickness
                             If grandchildNodes.Item(i).Name = "CircularToothThickness" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.circularToothThickness_mean_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "mean")
                                     Me.circularToothThickness_outer_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "outer")
                                 Else
@@ -256,7 +256,7 @@ Friend Class ClBevelgear
                             End If
                             'coneDistance
                             If grandchildNodes.Item(i).Name = "ConeDistance" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.coneDistance_inner_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "inner")
                                     Me.coneDistance_mean_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "mean")
                                     Me.coneDistance_outer_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "outer")
@@ -268,16 +268,16 @@ Friend Class ClBevelgear
                             End If
                         Next
                         'pitchAngle
-                        If steuerungszeichen0 = 0 Then
+                        If nodeIndex = 0 Then
                             ' These angles are attributes of the Result element itself, read after
                             ' its children have been scanned.
-                            Me.pitchAngle_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "pitchAngle")
-                            Me.faceAngle_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "faceAngle")
-                            Me.rootAngle_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "rootAngle")
+                            Me.pitchAngle_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "pitchAngle")
+                            Me.faceAngle_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "faceAngle")
+                            Me.rootAngle_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "rootAngle")
                         Else
-                            Me.pitchAngle_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "pitchAngle")
-                            Me.faceAngle_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "faceAngle")
-                            Me.rootAngle_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "rootAngle")
+                            Me.pitchAngle_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "pitchAngle")
+                            Me.faceAngle_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "faceAngle")
+                            Me.rootAngle_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "rootAngle")
                         End If
 
 
@@ -285,11 +285,11 @@ Friend Class ClBevelgear
                     '#####################################################################################################################
                     'Bearbeitungseinheiten
                     '#####################################################################################################################
-                    If childNodes.Item(steuerungszeichen1).Name = "MachineData" Then
-                        grandchildNodes = childNodes.Item(steuerungszeichen1).ChildNodes
+                    If childNodes.Item(childIndex).Name = "MachineData" Then
+                        grandchildNodes = childNodes.Item(childIndex).ChildNodes
                         For i = 0 To grandchildNodes.Count - 1
                             If grandchildNodes.Item(i).Name = "MillingHead" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     numberOfBladeGroups_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "numberOfBladeGroups")
                                 Else
                                     numberOfBladeGroups_rad = XML.GetAttrValuedbl(grandchildNodes.Item(i), "numberOfBladeGroups")
@@ -301,27 +301,27 @@ Friend Class ClBevelgear
                     'Referenzprofil
                     '##########################
 
-                    If childNodes.Item(steuerungszeichen1).Name = "ReferenceProfile" Then
+                    If childNodes.Item(childIndex).Name = "ReferenceProfile" Then
 
-                        If steuerungszeichen0 = 0 Then
-                            Me.kopfrundungsradius_rho_ao_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "kopfrundungsradius_rho_ao")
-                            Me.kopfhoehe_h_aP_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "kopfhoehe_h_aP")
-                            Me.fusshoehe_h_fP_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "fusshoehe_h_fP")
+                        If nodeIndex = 0 Then
+                            Me.kopfrundungsradius_rho_ao_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "kopfrundungsradius_rho_ao")
+                            Me.kopfhoehe_h_aP_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "kopfhoehe_h_aP")
+                            Me.fusshoehe_h_fP_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "fusshoehe_h_fP")
                         Else
-                            Me.kopfrundungsradius_rho_ao_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "kopfrundungsradius_rho_ao")
-                            Me.kopfhoehe_h_aP_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "kopfhoehe_h_aP")
-                            Me.fusshoehe_h_fP_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "fusshoehe_h_fP")
+                            Me.kopfrundungsradius_rho_ao_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "kopfrundungsradius_rho_ao")
+                            Me.kopfhoehe_h_aP_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "kopfhoehe_h_aP")
+                            Me.fusshoehe_h_fP_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "fusshoehe_h_fP")
                         End If
 
                     End If
                     '#####################################################################################################################
                     'Moulding Body
                     '#####################################################################################################################
-                    If childNodes.Item(steuerungszeichen1).Name = "MouldingBody" Then
-                        grandchildNodes = childNodes.Item(steuerungszeichen1).ChildNodes
+                    If childNodes.Item(childIndex).Name = "MouldingBody" Then
+                        grandchildNodes = childNodes.Item(childIndex).ChildNodes
                         For i = 0 To grandchildNodes.Count - 1
                             If grandchildNodes.Item(i).Name = "AdendumReduction" Then
-                                If steuerungszeichen0 = 0 Then
+                                If nodeIndex = 0 Then
                                     Me.adendumReduction_s_vam_ritzel = XML.GetAttrValuedbl(grandchildNodes.Item(i), "s_vam")
                                 Else
                                     Me.adendumReduction_s_vam_rad = XML.GetAttrValuedbl(grandchildNodes.Item(i), "s_vam")
@@ -332,25 +332,25 @@ Friend Class ClBevelgear
                     '#####################################################################################################################
                     'Accuracy
                     '#####################################################################################################################
-                    If childNodes.Item(steuerungszeichen1).Name = "Accuracy" Then
-                        If steuerungszeichen0 = 0 Then
-                            Me.accuracy_F_rT_ritzel = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "F_rT")
+                    If childNodes.Item(childIndex).Name = "Accuracy" Then
+                        If nodeIndex = 0 Then
+                            Me.accuracy_F_rT_ritzel = XML.GetAttrValuedbl(childNodes.Item(childIndex), "F_rT")
                         Else
-                            Me.accuracy_F_rT_rad = XML.GetAttrValuedbl(childNodes.Item(steuerungszeichen1), "F_rT")
+                            Me.accuracy_F_rT_rad = XML.GetAttrValuedbl(childNodes.Item(childIndex), "F_rT")
                         End If
                     End If
                 Next
                 '#####################################################################################################################
-                If knotenBevelGearList.Item(steuerungszeichen0).Attributes.GetNamedItem("nr").Value = gearnr Then
+                If knotenBevelGearList.Item(nodeIndex).Attributes.GetNamedItem("nr").Value = gearnr Then
 
-                    Me.toothTraceName = XML.GetAttrValue(knotenBevelGearList.Item(steuerungszeichen0), "toothTraceName")
-                    Me.meanNormalModule = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "meanNormalModule")
-                    Me.pressureAngle = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "pressureAngle")
-                    Me.helixAngle = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "helixAngle")
-                    Me.faceWidth = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "faceWidth")
-                    Me.thicknessModificationCoefficient = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "thicknessModificationCoefficient")
-                    Me.profileShift = XML.GetAttrValuedbl(knotenBevelGearList.Item(steuerungszeichen0), "profileShift")
-                    childNodes = knotenBevelGearList.Item(steuerungszeichen0).ChildNodes
+                    Me.toothTraceName = XML.GetAttrValue(knotenBevelGearList.Item(nodeIndex), "toothTraceName")
+                    Me.meanNormalModule = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "meanNormalModule")
+                    Me.pressureAngle = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "pressureAngle")
+                    Me.helixAngle = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "helixAngle")
+                    Me.faceWidth = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "faceWidth")
+                    Me.thicknessModificationCoefficient = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "thicknessModificationCoefficient")
+                    Me.profileShift = XML.GetAttrValuedbl(knotenBevelGearList.Item(nodeIndex), "profileShift")
+                    childNodes = knotenBevelGearList.Item(nodeIndex).ChildNodes
 
                     For i = 0 To childNodes.Count - 1
                         If childNodes.Item(i).Name = "MouldingBody" Then
@@ -454,11 +454,11 @@ Friend Class ClBevelgear
             '############################################################
             knotenBevelGearList = objCalcXML.GetElementsByTagName("ToothShape")
             If Not knotenBevelGearList.Item(0) Is Nothing Then
-                For steuerungszeichen0 = 0 To knotenBevelGearList.Count - 1
+                For nodeIndex = 0 To knotenBevelGearList.Count - 1
                     ' The last ToothShape that has children and whose parent's nr equals gearnr is
                     ' used. Earlier matches are overwritten. A parent without nr throws.
-                    If knotenBevelGearList.Item(steuerungszeichen0).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr And knotenBevelGearList.Item(steuerungszeichen0).HasChildNodes Then
-                        DeepNodeList = knotenBevelGearList.Item(steuerungszeichen0)
+                    If knotenBevelGearList.Item(nodeIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr And knotenBevelGearList.Item(nodeIndex).HasChildNodes Then
+                        DeepNodeList = knotenBevelGearList.Item(nodeIndex)
                     End If
                 Next
             Else
