@@ -154,7 +154,7 @@ Friend Class ClBevelgear
             Dim punkteNodeList As System.Xml.XmlNodeList
             Dim innerNodeList As System.Xml.XmlNodeList
             Dim objUserDefDoc As System.Xml.XmlDocument
-            Dim DeepNodeList As System.Xml.XmlNode = Nothing
+            Dim toothShapeNode As System.Xml.XmlNode = Nothing
             Dim nodeIndex As Integer
             Dim childIndex As Integer
 
@@ -458,7 +458,7 @@ Friend Class ClBevelgear
                     ' The last ToothShape that has children and whose parent's nr equals gearnr is
                     ' used. Earlier matches are overwritten. A parent without nr throws.
                     If knotenBevelGearList.Item(nodeIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr And knotenBevelGearList.Item(nodeIndex).HasChildNodes Then
-                        DeepNodeList = knotenBevelGearList.Item(nodeIndex)
+                        toothShapeNode = knotenBevelGearList.Item(nodeIndex)
                     End If
                 Next
             Else
@@ -466,8 +466,8 @@ Friend Class ClBevelgear
             End If
             ' No matching ToothShape with children means no profiles, so the call fails even
             ' though the gear data above was read.
-            If Not DeepNodeList Is Nothing Then
-                childNodes = DeepNodeList.ChildNodes
+            If Not toothShapeNode Is Nothing Then
+                childNodes = toothShapeNode.ChildNodes
                 If Not childNodes.Item(0) Is Nothing Then
                     ' The ToothShape element needs at least ANZAHLPROFILE child nodes, one per
                     ' profile in order. With fewer, Item(i) is Nothing and the call fails.
