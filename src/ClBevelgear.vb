@@ -566,7 +566,7 @@ Friend Class ClBevelgear
     ''' </summary>
     Private Function CreatePoint3DArray(ByRef punkteNodeList As System.Xml.XmlNodeList) As Point3D()
         Dim returnArray() As Point3D = Nothing
-        Dim testPointListe As Point3D
+        Dim testPunkt As Point3D
         Dim letzterPunkt As Point3D = Nothing
         Dim aktuellerPunkt As Point3D = Nothing
         Dim gleich As Boolean
@@ -576,10 +576,10 @@ Friend Class ClBevelgear
         ' nodes are skipped but still count toward the last-index test below.
         For i = 0 To punkteNodeList.Count - 1
             If punkteNodeList.Item(i).Name = "point" Then
-                testPointListe = New Point3D(XML.GetAttrValuedbl(punkteNodeList.Item(i), "x"), XML.GetAttrValuedbl(punkteNodeList.Item(i), "y"), XML.GetAttrValuedbl(punkteNodeList.Item(i), "z"))
+                testPunkt = New Point3D(XML.GetAttrValuedbl(punkteNodeList.Item(i), "x"), XML.GetAttrValuedbl(punkteNodeList.Item(i), "y"), XML.GetAttrValuedbl(punkteNodeList.Item(i), "z"))
                 If Not letzterPunkt Is Nothing Then
                     'abstand zum Vorgänger
-                    If testPointListe.Distance(letzterPunkt) < Allgemeines.accuracy Then
+                    If testPunkt.Distance(letzterPunkt) < Allgemeines.accuracy Then
                         gleich = True
                     Else : gleich = False
                     End If
@@ -590,20 +590,20 @@ Friend Class ClBevelgear
                 ' itself a point.
                 If i = punkteNodeList.Count - 1 Then
                     If Not gleich Then
-                        letzterPunkt = testPointListe
+                        letzterPunkt = testPunkt
                         ReDim Preserve returnArray(anzahl)
-                        returnArray(anzahl) = testPointListe
+                        returnArray(anzahl) = testPunkt
                         anzahl += 1
                     Else
-                        returnArray(anzahl - 1) = testPointListe
+                        returnArray(anzahl - 1) = testPunkt
                     End If
                 ElseIf Not gleich Then
-                    letzterPunkt = testPointListe
+                    letzterPunkt = testPunkt
                     ReDim Preserve returnArray(anzahl)
-                    returnArray(anzahl) = testPointListe
+                    returnArray(anzahl) = testPunkt
                     anzahl += 1
                 End If
-                aktuellerPunkt = testPointListe
+                aktuellerPunkt = testPunkt
             End If
         Next
         If Not returnArray Is Nothing Then
