@@ -151,7 +151,6 @@ Friend Class ClBevelgear
             Dim punkteTipPatchNodeList(ClBevelgear.ANZAHLPROFILE - 1) As System.Xml.XmlNodeList
             Dim childNodes As System.Xml.XmlNodeList
             Dim grandchildNodes As System.Xml.XmlNodeList
-            Dim punkteNodeList As System.Xml.XmlNodeList
             Dim innerNodeList As System.Xml.XmlNodeList
             Dim objUserDefDoc As System.Xml.XmlDocument
             Dim toothShapeNode As System.Xml.XmlNode = Nothing
