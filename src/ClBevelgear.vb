@@ -171,7 +171,6 @@ Friend Class ClBevelgear
                 Me.steuerungszeichen1Replacement = 2
             Else
                 Me.isRitzel = False
-                Me.isRitzel = False
                 Me.steuerungszeichen0Replacement = 2
                 Me.steuerungszeichen1Replacement = 1
             End If
