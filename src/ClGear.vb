@@ -660,13 +660,12 @@ Friend Class ClGear
                     If nodes(iqIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr Then
                         If type = "Zahnwelle" Then
                             Dim tlerr_Kugel As System.Xml.XmlNode
-                            ' toleranznormID is 0 when the attribute is absent, the same value as
-                            ' DIN5480_ID.
+                            ' toleranznormID is DIN5480_ID when the attribute is absent.
                             tlerr_Kugel = nodes(iqIndex).Attributes.GetNamedItem("toleranznormID")
                             If Not tlerr_Kugel Is Nothing Then
                                 toleranznormID = XML.GetAttrValuedbl(nodes(iqIndex), "toleranznormID")
                             Else
-                                toleranznormID = 0
+                                toleranznormID = DIN5480_ID
                             End If
                             zd_name = XML.GetAttrValue(nodes(iqIndex), "abmassreihe")
                             ' messungsart is set only when messungsartID exists; otherwise it
