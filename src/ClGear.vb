@@ -659,10 +659,10 @@ Friend Class ClGear
                 If nodes(iqIndex).ParentNode.Name = "Gear" Then
                     If nodes(iqIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr Then
                         If type = "Zahnwelle" Then
-                            Dim tlerr_Kugel As System.Xml.XmlNode
+                            Dim attrNode As System.Xml.XmlNode
                             ' toleranznormID is DIN5480_ID when the attribute is absent.
-                            tlerr_Kugel = nodes(iqIndex).Attributes.GetNamedItem("toleranznormID")
-                            If Not tlerr_Kugel Is Nothing Then
+                            attrNode = nodes(iqIndex).Attributes.GetNamedItem("toleranznormID")
+                            If Not attrNode Is Nothing Then
                                 toleranznormID = XML.GetAttrValuedbl(nodes(iqIndex), "toleranznormID")
                             Else
                                 toleranznormID = DIN5480_ID
@@ -671,8 +671,8 @@ Friend Class ClGear
                             ' messungsart is set only when messungsartID exists; otherwise it
                             ' keeps its earlier value. 0 selects the actual text, and any other
                             ' value selects the effective text.
-                            tlerr_Kugel = nodes(iqIndex).Attributes.GetNamedItem("messungsartID")
-                            If Not tlerr_Kugel Is Nothing Then
+                            attrNode = nodes(iqIndex).Attributes.GetNamedItem("messungsartID")
+                            If Not attrNode Is Nothing Then
                                 ' Messungsart ACTUAL
                                 If XML.GetAttrValuedbl(nodes(iqIndex), "messungsartID") = 0 Then
                                     messungsart = lang.getText("txtActual")
@@ -982,9 +982,9 @@ Friend Class ClGear
                 d_Bezug = XML.GetAttrValuedbl(nodes(0), "db")
                 pName = XML.GetAttrValue(nodes(0), "normbezeichnung")
 
-                Dim tlerr_Kugel As System.Xml.XmlNode
-                tlerr_Kugel = nodes(0).Attributes.GetNamedItem("normbezeichnung2")
-                If Not tlerr_Kugel Is Nothing Then
+                Dim attrNode As System.Xml.XmlNode
+                attrNode = nodes(0).Attributes.GetNamedItem("normbezeichnung2")
+                If Not attrNode Is Nothing Then
                     pName2 = XML.GetAttrValue(nodes(0), "normbezeichnung2")
                 Else
                     pName2 = ""
