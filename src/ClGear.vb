@@ -841,12 +841,12 @@ Friend Class ClGear
             While iqIndex <= searchEnd
                 If nodes(iqIndex).ParentNode.Name = "Gear" Then
                     If nodes(iqIndex).ParentNode.Attributes.GetNamedItem("nr").Value = gearnr Then
-                        Dim j1 As System.Xml.XmlNode = nodes.Item(iqIndex)
+                        Dim materialNode As System.Xml.XmlNode = nodes.Item(iqIndex)
                         ' Only attributes actually present are assigned. A missing sMaterialType
                         ' leaves material_type at its earlier value, --- on a new object.
-                        If j1.Attributes.Count > 0 Then
-                            For attrIndex As Integer = 0 To j1.Attributes.Count - 1
-                                Select Case j1.Attributes.Item(attrIndex).Name
+                        If materialNode.Attributes.Count > 0 Then
+                            For attrIndex As Integer = 0 To materialNode.Attributes.Count - 1
+                                Select Case materialNode.Attributes.Item(attrIndex).Name
                                     Case "name"
                                         material_name = XML.GetAttrValue(nodes(iqIndex), "name")
                                     Case "Hardness"
