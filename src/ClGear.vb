@@ -1970,12 +1970,6 @@ Friend Class ClGear
 
             If Not Iscopy Then
 
-                Dim kkx As Object
-                Dim kky As Double
-
-                kkx = KKEpoints(lengthKKE1array).x
-                kky = KKEpoints(lengthKKE1array).y
-
                 point2 = New SyroTec.ClGearPoint
                 ReDim Preserve k1Point(ittInt2)
                 am(0) = KKEpoints(lengthKKE1array).x
