@@ -1933,30 +1933,30 @@ Friend Class ClGear
 
         Dim am(1) As Double
 
-        Dim optttPoint As Object
+        Dim kkePoint As Object
 
-        Dim lengthKKE1array As Object
-        Dim ittInt2 As Short
+        Dim pointIndex As Object
+        Dim keptCount As Short
 
         ' Inserting and Checking
 
-        lengthKKE1array = UBound(KKEpoints)
+        pointIndex = UBound(KKEpoints)
 
-        ittInt2 = 0
+        keptCount = 0
 
         Dim Iscopy As Boolean
 
 
-        ' lengthKKE1array counts down from UBound while For Each walks forward. Only the counter
+        ' pointIndex counts down from UBound while For Each walks forward. Only the counter
         ' picks the point, so points are handled last to first.
-        For Each optttPoint In KKEpoints
+        For Each kkePoint In KKEpoints
 
             Iscopy = False
 
             ' Only the first input point, handled last, is tested, and only against the flank
             ' start. A match within accuracy is dropped so the joint is not stored twice.
-            If lengthKKE1array = 0 Then
-                If Math.Sqrt((FL1array(0).x - KKEpoints(lengthKKE1array).x) ^ 2 + (FL1array(0).y - KKEpoints(lengthKKE1array).y) ^ 2) < accuracy Then
+            If pointIndex = 0 Then
+                If Math.Sqrt((FL1array(0).x - KKEpoints(pointIndex).x) ^ 2 + (FL1array(0).y - KKEpoints(pointIndex).y) ^ 2) < accuracy Then
                     ' point already inserted
                     Iscopy = True
                 End If
@@ -1964,37 +1964,37 @@ Friend Class ClGear
 
             ' The last input point, handled first, is always kept. With a single point this also
             ' overrides the test above.
-            If lengthKKE1array = UBound(KKEpoints) Then
+            If pointIndex = UBound(KKEpoints) Then
                 Iscopy = False
             End If
 
             If Not Iscopy Then
 
                 point2 = New SyroTec.ClGearPoint
-                ReDim Preserve k1Point(ittInt2)
-                am(0) = KKEpoints(lengthKKE1array).x
-                am(1) = KKEpoints(lengthKKE1array).y
+                ReDim Preserve k1Point(keptCount)
+                am(0) = KKEpoints(pointIndex).x
+                am(1) = KKEpoints(pointIndex).y
 
                 point2.PointK = am.Clone
-                k1Point(ittInt2) = point2
+                k1Point(keptCount) = point2
 
-                ittInt2 = ittInt2 + 1
+                keptCount = keptCount + 1
 
             End If
 
-            lengthKKE1array = lengthKKE1array - 1
+            pointIndex = pointIndex - 1
 
-        Next optttPoint
+        Next kkePoint
 
-        lengthKKE1array = 0
+        pointIndex = 0
 
-        For Each optttPoint In k1Point
+        For Each kkePoint In k1Point
 
             ' Allocate Points to KKE1array
 
-            KKE1array = optttPoint
+            KKE1array = kkePoint
 
-        Next optttPoint
+        Next kkePoint
 
         ' Allocate Points to KKE2array ( Mirroring )
 
@@ -2005,12 +2005,12 @@ Friend Class ClGear
         ' and ' negates x.
         KKE2array = FL2array(UBound(FL2array))
 
-        For lengthKKE1array = UBound(KKE1array) - 1 To 0 Step -1
+        For pointIndex = UBound(KKE1array) - 1 To 0 Step -1
 
             point2 = New SyroTec.ClGearPoint
 
-            am(0) = CDbl((KKE1array(lengthKKE1array).x) * -1)
-            am(1) = CDbl(KKE1array(lengthKKE1array).y)
+            am(0) = CDbl((KKE1array(pointIndex).x) * -1)
+            am(1) = CDbl(KKE1array(pointIndex).y)
 
             point2.PointK = am
 
