@@ -2062,8 +2062,8 @@ Friend Class ClGear
     Private Sub CreateFeetSpline(ByRef feetpoints1() As ClGearPoint)
 
         Dim lengthfeetpoints1 As Short
-        Dim bttInt4 As Short
-        Dim photocheck As Boolean
+        Dim keptCount As Short
+        Dim Iscopy As Boolean
         Dim i As Short
         Dim old_x As Object = Nothing
         Dim old_y As Double
@@ -2073,50 +2073,50 @@ Friend Class ClGear
         ' Inserting and Checking
 
         lengthfeetpoints1 = UBound(feetpoints1)
-        bttInt4 = 0
-        photocheck = False
+        keptCount = 0
+        Iscopy = False
 
         For i = 0 To lengthfeetpoints1
 
             ' old_x is read only after a point has been kept, so its initial Nothing never enters
             ' the distance.
-            If bttInt4 > 0 Then
+            If keptCount > 0 Then
 
                 If Math.Sqrt((feetpoints1(i).x - old_x) ^ 2 + (feetpoints1(i).y - old_y) ^ 2) < accuracy Then
-                    photocheck = True
+                    Iscopy = True
                 End If
 
                 ' The final point is kept even when it is a near duplicate, so the spline ends on
                 ' the file's last point.
                 If i = lengthfeetpoints1 Then
-                    photocheck = False
+                    Iscopy = False
                 End If
 
             End If
 
-            If Not photocheck Then
+            If Not Iscopy Then
                 old_x = feetpoints1(i).x
                 old_y = feetpoints1(i).y
-                photocheck = False
+                Iscopy = False
                 ' feetpoints is a class field. ReDim Preserve at index 0 truncates it, so points
                 ' left from an earlier call are dropped.
-                ReDim Preserve feetpoints(bttInt4)
-                feetpoints(bttInt4) = feetpoints1(i)
-                bttInt4 = bttInt4 + 1
+                ReDim Preserve feetpoints(keptCount)
+                feetpoints(keptCount) = feetpoints1(i)
+                keptCount = keptCount + 1
             Else
-                photocheck = False
+                Iscopy = False
             End If
 
         Next i
 
-        For i = bttInt4 - 1 To 0 Step -1
+        For i = keptCount - 1 To 0 Step -1
 
             FUarray = feetpoints(i)
 
         Next
 
         ' Starting at 1 avoids a second copy of point 0, where the reverse pass ended.
-        For i = 1 To bttInt4 - 1
+        For i = 1 To keptCount - 1
 
             MYPOINT_AM(0) = -1 * feetpoints(i).x
             MYPOINT_AM(1) = feetpoints(i).y
