@@ -2135,27 +2135,27 @@ Friend Class ClGear
     ''' </summary>
     Private Sub CreateFlankSpline(ByRef flankpoints1() As ClGearPoint)
 
-        Dim PAM() As ClGearPoint = Nothing
+        Dim fl1Points() As ClGearPoint = Nothing
         Dim point2 As SyroTec.ClGearPoint
-        Dim ltPoint_x, ie_do As Object
-        Dim vdPoint_y As Double
+        Dim flankPoint, pointIndex As Object
+        Dim lastMirrorIndex As Double
         Dim more(1) As Double
-        Dim iqi As Short
+        Dim keptCount As Short
         Dim Iscopy As Boolean
         Dim last_x As Object = Nothing
         Dim last_y As Double
 
-        ie_do = UBound(flankpoints1)
-        iqi = 0
+        pointIndex = UBound(flankpoints1)
+        keptCount = 0
 
-        ' ie_do counts down from UBound while For Each walks forward. Only ie_do picks the point,
+        ' pointIndex counts down from UBound while For Each walks forward. Only pointIndex picks the point,
         ' so points are read last to first.
-        For Each ltPoint_x In flankpoints1
+        For Each flankPoint In flankpoints1
             Iscopy = False
             ' The first flank point is compared only with the joint it meets: FUarray(0) when a
             ' root spline was built, EndeKonstruierteEvolvente otherwise. Within accuracy it is
             ' dropped so the joint is not stored twice.
-            If ie_do = 0 Then
+            If pointIndex = 0 Then
 
                 ' Dies ist eine geänderte Version welche den Fehler der fehlenden Zähne beheben soll. ( Modul Kopfkantengravur und Kopfbruch  ===> KK - Array
                 ' ===> Es wird nun der Endpunkt der ersten unsimulierten XY- Evolventen
@@ -2163,14 +2163,14 @@ Friend Class ClGear
 
                 If tool_index <> 2 Then
 
-                    If Math.Sqrt((FUarray(0).x - flankpoints1(ie_do).x) ^ 2 + (FUarray(0).y - flankpoints1(ie_do).y) ^ 2) < accuracy Then
+                    If Math.Sqrt((FUarray(0).x - flankpoints1(pointIndex).x) ^ 2 + (FUarray(0).y - flankpoints1(pointIndex).y) ^ 2) < accuracy Then
                         ' point already inserted
                         Iscopy = True
                     End If
 
                 Else
-                    If (Math.Sqrt((EndeKonstruierteEvolvente.x - flankpoints1(ie_do).x) ^ 2 +
-                                (EndeKonstruierteEvolvente.y - flankpoints1(ie_do).y) ^ 2) < accuracy) Then
+                    If (Math.Sqrt((EndeKonstruierteEvolvente.x - flankpoints1(pointIndex).x) ^ 2 +
+                                (EndeKonstruierteEvolvente.y - flankpoints1(pointIndex).y) ^ 2) < accuracy) Then
 
                         Iscopy = True
 
@@ -2181,39 +2181,39 @@ Friend Class ClGear
             Else
                 ' On the first pass last_x is still Nothing. Whatever this gives is overridden
                 ' below, because the first point handled is always kept.
-                If Math.Sqrt((CDbl(flankpoints1(ie_do).x) - last_x) ^ 2 + (flankpoints1(ie_do).y - last_y) ^ 2) < accuracy Then
+                If Math.Sqrt((CDbl(flankpoints1(pointIndex).x) - last_x) ^ 2 + (flankpoints1(pointIndex).y - last_y) ^ 2) < accuracy Then
                     ' point already inserted
                     Iscopy = True
                 End If
             End If
 
             ' The last input point, handled first, is always kept.
-            If ie_do = UBound(flankpoints1) Then
+            If pointIndex = UBound(flankpoints1) Then
 
                 Iscopy = False
 
             End If
 
             If Not Iscopy Then
-                last_x = flankpoints1(ie_do).x
-                last_y = flankpoints1(ie_do).y
+                last_x = flankpoints1(pointIndex).x
+                last_y = flankpoints1(pointIndex).y
                 point2 = New SyroTec.ClGearPoint
-                ReDim Preserve PAM(iqi)
-                more(0) = flankpoints1(ie_do).x
-                more(1) = flankpoints1(ie_do).y
+                ReDim Preserve fl1Points(keptCount)
+                more(0) = flankpoints1(pointIndex).x
+                more(1) = flankpoints1(pointIndex).y
                 point2.PointK = more.Clone
-                PAM(iqi) = point2
-                iqi = iqi + 1
+                fl1Points(keptCount) = point2
+                keptCount = keptCount + 1
             End If
 
-            ie_do = ie_do - 1
+            pointIndex = pointIndex - 1
 
-        Next ltPoint_x
+        Next flankPoint
 
-        ' PAM already holds the points in reverse input order. The test below reads
+        ' fl1Points already holds the points in reverse input order. The test below reads
         ' Allgemeines.gear.tool_index, not this object's tool_index, which the loop above used.
-        For Each ltPoint_x In PAM
-            FL1array = ltPoint_x
+        For Each flankPoint In fl1Points
+            FL1array = flankPoint
         Next
 
         ' Neuberechnung von FL1array und FL2array
@@ -2239,33 +2239,33 @@ Friend Class ClGear
                 point2.PointK = more
                 FL2array = point2
 
-                vdPoint_y = UBound(FL1array) - 1
+                lastMirrorIndex = UBound(FL1array) - 1
             Else
 
-                vdPoint_y = UBound(FL1array)
+                lastMirrorIndex = UBound(FL1array)
 
             End If
 
         Else
 
             ' FUarray(0) and FUarray's last point are mirror images (see CreateFeetSpline), so
-            ' both flanks end on the root spline. Example: PAM = A, B, C gives FL1 = A, B, C, F
+            ' both flanks end on the root spline. Example: fl1Points = A, B, C gives FL1 = A, B, C, F
             ' and FL2 = F', C', B', A', where F' is FUarray's last point.
             FL1array = FUarray(0)
             FL2array = FUarray(UBound(FUarray))
-            vdPoint_y = UBound(FL1array) - 1
+            lastMirrorIndex = UBound(FL1array) - 1
 
         End If
 
 
-        ' vdPoint_y is the last FL1array index to mirror. The loop walks backwards, so FL2array
+        ' lastMirrorIndex is the last FL1array index to mirror. The loop walks backwards, so FL2array
         ' runs in the opposite direction to FL1array.
-        For ie_do = vdPoint_y To 0 Step -1
+        For pointIndex = lastMirrorIndex To 0 Step -1
 
             point2 = New SyroTec.ClGearPoint
 
-            more(0) = CDbl((FL1array(ie_do).x) * -1)
-            more(1) = CDbl(FL1array(ie_do).y)
+            more(0) = CDbl((FL1array(pointIndex).x) * -1)
+            more(1) = CDbl(FL1array(pointIndex).y)
 
             point2.PointK = more
 
