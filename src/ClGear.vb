@@ -2181,7 +2181,7 @@ Friend Class ClGear
             Else
                 ' On the first pass last_x is still Nothing. Whatever this gives is overridden
                 ' below, because the first point handled is always kept.
-                If Math.Sqrt((CDbl(flankpoints1(pointIndex).x) - last_x) ^ 2 + (flankpoints1(pointIndex).y - last_y) ^ 2) < accuracy Then
+                If Math.Sqrt((flankpoints1(pointIndex).x - last_x) ^ 2 + (flankpoints1(pointIndex).y - last_y) ^ 2) < accuracy Then
                     ' point already inserted
                     Iscopy = True
                 End If
