@@ -13,7 +13,7 @@ Module OffsetSplines
     ''' arguments is assigned here, so the caller's values stay as passed.
     ''' </summary>
     Function getPoint(ByRef richtungsArray() As Integer, ByRef point As Object, ByRef auslauf As Double, ByRef helPitch As Double, ByRef richtung As Integer, ByRef prozent As Double, ByRef anfang As Boolean, ByRef isFace As Boolean, ByRef ursprung() As Double, ByRef rootX As Double, ByRef rootY As Double) As Double()
-        Dim wx, winkelBerechnungRad, z, y, x, zWinkelKoordinate, point_out(2) As Double
+        Dim wx, winkelBerechnungRad, z, y, zWinkelKoordinate, point_out(2) As Double
         Dim schraegungsrichtung_z As Boolean
         Dim y_neu, z_neu As Double
         If richtung = 1 Then
@@ -288,20 +288,16 @@ Module OffsetSplines
     ''' </summary>
     Function profilErzeugenFraeser(ByRef part As ModelDoc2, ByRef richtungsArray() As Integer, ByRef helPitch As Double, ByRef auslauf As Double, ByRef richtung As Double, ByRef prozent As Double, ByRef anfang As Boolean, ByRef isFace As Boolean, ByRef ursprung() As Double, ByRef rootX As Double, ByRef rootY As Double) As Sketch
         Dim sketchBasic As Sketch = Nothing
-        Dim skSpline As SketchSpline = Nothing
         Dim skSpline_length() As SketchSpline
         Dim skSelect As SelectData
-        Dim swFeat As Feature = Nothing
         Dim spline_anzahl_alt As Integer
         Dim spline_length() As Double
         Dim point As Object
         Dim selectedPlaneName As String = ""
-        Dim sSplineArray() As SketchSpline
         Dim dim_callout1 As Callout = Nothing
         Dim schraegungsrichtung_z As Integer
         Dim spline_indexInt As Integer
         Dim point_array() As Double
-        Dim point_out() As Double = Nothing
 
         ReDim skSpline_length(5)
         ' Insert3DSketch toggles. This call opens the 3D sketch that CreateSpline draws into, and
@@ -313,7 +309,7 @@ Module OffsetSplines
         If gear.KK Then
             'kopfkreis aussen
             ReDim spline_length(5)
-            Dim point_kopf_in(), kopf_aussen_radius, z_pos As Double
+            Dim point_kopf_in() As Double
             point_kopf_in = getPoint(richtungsArray, gear.KK1array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
             spline_length(0) = point_kopf_in(0)
             spline_length(1) = point_kopf_in(1)
@@ -369,7 +365,7 @@ Module OffsetSplines
         'fuss 3
         If gear.KK Then
             ReDim spline_length(5)
-            Dim point_kopf_in(), kopf_aussen_radius, z_pos As Double
+            Dim point_kopf_in() As Double
             ' Runs from KK2array(1) to KK2array(0), the reverse order of the KK1 spline.
             point_kopf_in = getPoint(richtungsArray, gear.KK2array(1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
             spline_length(0) = point_kopf_in(0)
@@ -417,7 +413,7 @@ Module OffsetSplines
             End If
 
         Else
-            Dim point_kopf_in(), kopf_aussen_radius As Double
+            Dim point_kopf_in() As Double
 
             ' Without KK, the closing spline joins the first FL1array point to the last FL2array
             ' point. With gear.z > 0 it passes through a point on the Y axis at 1.1 times the y of
@@ -631,7 +627,6 @@ Module OffsetSplines
                 End If
             End If
 
-            Dim Wwinkel As Double
             ' Corner rounding over the last breite. With d = (i - _ascInt) / 1000, capped at
             ' breite, the offset is breite - Sqrt(breite² - d²), which traces a quarter circle of
             ' radius breite. Example: breite 0.02 and d 0.012 give a root of 0.016 and an offset
@@ -745,7 +740,6 @@ Module OffsetSplines
                 End If
             End If
 
-            Dim Wwinkel As Double
             For i = 0 To spline_anzahl - 1
                 winkel_goerad = i / 1000
                 If winkel_goerad > breite Then
@@ -923,7 +917,6 @@ Module OffsetSplines
             End If
         End If
 
-        Dim Wwinkel As Double
         For i = _ascInt To spline_anzahl - 1
             winkel_goerad = (i - _ascInt) / 1000
             If winkel_goerad > breite Then
