@@ -295,7 +295,7 @@ Module OffsetSplines
         Dim point As Object
         Dim selectedPlaneName As String = ""
         Dim dim_callout1 As Callout = Nothing
-        Dim schraegungsrichtung_z As Integer
+        Dim selectionMark As Integer
         Dim spline_indexInt As Integer
         Dim point_array() As Double
 
@@ -470,9 +470,9 @@ Module OffsetSplines
         ' or inference. It is set back to False once the plane sketch is closed.
         part.SketchManager.AddToDB = True
         ' Selects the new plane by name so InsertSketch opens a sketch on it; that open sketch
-        ' becomes the return value. schraegungsrichtung_z is never assigned in this function, so
+        ' becomes the return value. selectionMark is never assigned in this function, so
         ' the selection mark passed is 0.
-        part.Extension.SelectByID2(selectedPlaneName, "PLANE", 0, 0, 0, False, schraegungsrichtung_z, dim_callout1, 0)
+        part.Extension.SelectByID2(selectedPlaneName, "PLANE", 0, 0, 0, False, selectionMark, dim_callout1, 0)
         part.SketchManager.InsertSketch(True)
         profilErzeugenFraeser = part.GetActiveSketch2
 
