@@ -288,10 +288,10 @@ Module OffsetSplines
     ''' </summary>
     Function profilErzeugenFraeser(ByRef part As ModelDoc2, ByRef richtungsArray() As Integer, ByRef helPitch As Double, ByRef auslauf As Double, ByRef richtung As Double, ByRef prozent As Double, ByRef anfang As Boolean, ByRef isFace As Boolean, ByRef ursprung() As Double, ByRef rootX As Double, ByRef rootY As Double) As Sketch
         Dim sketchBasic As Sketch = Nothing
-        Dim skSpline_length() As SketchSpline
+        Dim skSplines() As SketchSpline
         Dim skSelect As SelectData
         Dim spline_anzahl_alt As Integer
-        Dim spline_length() As Double
+        Dim splinePoints() As Double
         Dim point As Object
         Dim selectedPlaneName As String = ""
         Dim dim_callout1 As Callout = Nothing
@@ -299,7 +299,7 @@ Module OffsetSplines
         Dim spline_indexInt As Integer
         Dim point_array() As Double
 
-        ReDim skSpline_length(5)
+        ReDim skSplines(5)
         ' Insert3DSketch toggles. This call opens the 3D sketch that CreateSpline draws into, and
         ' the matching call after the splines closes it.
         part.SketchManager.Insert3DSketch(True)
@@ -308,17 +308,17 @@ Module OffsetSplines
 
         If gear.KK Then
             'kopfkreis aussen
-            ReDim spline_length(5)
+            ReDim splinePoints(5)
             Dim point_kopf_in() As Double
             point_kopf_in = getPoint(richtungsArray, gear.KK1array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(0) = point_kopf_in(0)
-            spline_length(1) = point_kopf_in(1)
-            spline_length(2) = point_kopf_in(2)
+            splinePoints(0) = point_kopf_in(0)
+            splinePoints(1) = point_kopf_in(1)
+            splinePoints(2) = point_kopf_in(2)
             point_kopf_in = getPoint(richtungsArray, gear.KK1array(1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(3) = point_kopf_in(0)
-            spline_length(4) = point_kopf_in(1)
-            spline_length(5) = point_kopf_in(2)
-            skSpline_length(0) = part.CreateSpline(spline_length)
+            splinePoints(3) = point_kopf_in(0)
+            splinePoints(4) = point_kopf_in(1)
+            splinePoints(5) = point_kopf_in(2)
+            skSplines(0) = part.CreateSpline(splinePoints)
 
         End If
 
@@ -327,89 +327,89 @@ Module OffsetSplines
         ' Each spline takes a flat x, y, z list with three entries per point. FL1length must equal
         ' the number of points in FL1array for the list to be filled exactly. The same holds for
         ' FUlength and FL2length below.
-        ReDim spline_length(gear.FL1length * 3 - 1)
+        ReDim splinePoints(gear.FL1length * 3 - 1)
 
         For Each point In gear.FL1array
             point_array = getPoint(richtungsArray, point, auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(spline_anzahl_alt) = point_array(0)
-            spline_length(spline_anzahl_alt + 1) = point_array(1)
-            spline_length(spline_anzahl_alt + 2) = point_array(2)
+            splinePoints(spline_anzahl_alt) = point_array(0)
+            splinePoints(spline_anzahl_alt + 1) = point_array(1)
+            splinePoints(spline_anzahl_alt + 2) = point_array(2)
             spline_anzahl_alt += 3
         Next
-        skSpline_length(1) = part.CreateSpline(spline_length)
+        skSplines(1) = part.CreateSpline(splinePoints)
 
         'flanke 2
         spline_anzahl_alt = 0
-        ReDim spline_length(gear.FUlength * 3 - 1)
+        ReDim splinePoints(gear.FUlength * 3 - 1)
         For Each point In gear.FUarray
             point_array = getPoint(richtungsArray, point, auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(spline_anzahl_alt) = point_array(0)
-            spline_length(spline_anzahl_alt + 1) = point_array(1)
-            spline_length(spline_anzahl_alt + 2) = point_array(2)
+            splinePoints(spline_anzahl_alt) = point_array(0)
+            splinePoints(spline_anzahl_alt + 1) = point_array(1)
+            splinePoints(spline_anzahl_alt + 2) = point_array(2)
             spline_anzahl_alt += 3
         Next
-        skSpline_length(2) = part.CreateSpline(spline_length)
+        skSplines(2) = part.CreateSpline(splinePoints)
 
         'fuss 2
         spline_anzahl_alt = 0
-        ReDim spline_length(gear.FL2length * 3 - 1)
+        ReDim splinePoints(gear.FL2length * 3 - 1)
         For Each point In gear.FL2array
             point_array = getPoint(richtungsArray, point, auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(spline_anzahl_alt) = point_array(0)
-            spline_length(spline_anzahl_alt + 1) = point_array(1)
-            spline_length(spline_anzahl_alt + 2) = point_array(2)
+            splinePoints(spline_anzahl_alt) = point_array(0)
+            splinePoints(spline_anzahl_alt + 1) = point_array(1)
+            splinePoints(spline_anzahl_alt + 2) = point_array(2)
             spline_anzahl_alt += 3
         Next
-        skSpline_length(3) = part.CreateSpline(spline_length)
+        skSplines(3) = part.CreateSpline(splinePoints)
 
         'fuss 3
         If gear.KK Then
-            ReDim spline_length(5)
+            ReDim splinePoints(5)
             Dim point_kopf_in() As Double
             ' Runs from KK2array(1) to KK2array(0), the reverse order of the KK1 spline.
             point_kopf_in = getPoint(richtungsArray, gear.KK2array(1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(0) = point_kopf_in(0)
-            spline_length(1) = point_kopf_in(1)
-            spline_length(2) = point_kopf_in(2)
+            splinePoints(0) = point_kopf_in(0)
+            splinePoints(1) = point_kopf_in(1)
+            splinePoints(2) = point_kopf_in(2)
             point_kopf_in = getPoint(richtungsArray, gear.KK2array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-            spline_length(3) = point_kopf_in(0)
-            spline_length(4) = point_kopf_in(1)
-            spline_length(5) = point_kopf_in(2)
-            skSpline_length(4) = part.CreateSpline(spline_length)
+            splinePoints(3) = point_kopf_in(0)
+            splinePoints(4) = point_kopf_in(1)
+            splinePoints(5) = point_kopf_in(2)
+            skSplines(4) = part.CreateSpline(splinePoints)
 
             ' Closing spline 5 joins KK1array(0), the start of spline 0, with KK2array(1), the
             ' start of spline 4. With gear.z > 0 it passes through a middle point on the Y axis at
-            ' 0.55 * d_a; otherwise it is a two-point spline, and spline_length keeps the
+            ' 0.55 * d_a; otherwise it is a two-point spline, and splinePoints keeps the
             ' six-entry size set above.
             If gear.z > 0 Then
-                ReDim spline_length(8)
+                ReDim splinePoints(8)
                 point_kopf_in = getPoint(richtungsArray, gear.KK1array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(0) = point_kopf_in(0)
-                spline_length(1) = point_kopf_in(1)
-                spline_length(2) = point_kopf_in(2)
+                splinePoints(0) = point_kopf_in(0)
+                splinePoints(1) = point_kopf_in(1)
+                splinePoints(2) = point_kopf_in(2)
                 ' This helper point goes through getPoint like every profile point, so it gets the
                 ' same helix and rounding transform.
                 point_kopf_in = getPoint(richtungsArray, New Point3D(0, gear.d_a * 0.55, 0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(3) = point_kopf_in(0)
-                spline_length(4) = point_kopf_in(1)
-                spline_length(5) = point_kopf_in(2)
+                splinePoints(3) = point_kopf_in(0)
+                splinePoints(4) = point_kopf_in(1)
+                splinePoints(5) = point_kopf_in(2)
                 point_kopf_in = getPoint(richtungsArray, gear.KK2array(1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(6) = point_kopf_in(0)
-                spline_length(7) = point_kopf_in(1)
-                spline_length(8) = point_kopf_in(2)
-                skSpline_length(5) = part.CreateSpline(spline_length)
+                splinePoints(6) = point_kopf_in(0)
+                splinePoints(7) = point_kopf_in(1)
+                splinePoints(8) = point_kopf_in(2)
+                skSplines(5) = part.CreateSpline(splinePoints)
             Else
 
 
                 point_kopf_in = getPoint(richtungsArray, gear.KK2array(1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(0) = point_kopf_in(0)
-                spline_length(1) = point_kopf_in(1)
-                spline_length(2) = point_kopf_in(2)
+                splinePoints(0) = point_kopf_in(0)
+                splinePoints(1) = point_kopf_in(1)
+                splinePoints(2) = point_kopf_in(2)
                 point_kopf_in = getPoint(richtungsArray, gear.KK1array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(3) = point_kopf_in(0)
-                spline_length(4) = point_kopf_in(1)
-                spline_length(5) = point_kopf_in(2)
-                skSpline_length(5) = part.CreateSpline(spline_length)
+                splinePoints(3) = point_kopf_in(0)
+                splinePoints(4) = point_kopf_in(1)
+                splinePoints(5) = point_kopf_in(2)
+                skSplines(5) = part.CreateSpline(splinePoints)
             End If
 
         Else
@@ -419,33 +419,33 @@ Module OffsetSplines
             ' point. With gear.z > 0 it passes through a point on the Y axis at 1.1 times the y of
             ' the first FL1 point.
             If gear.z > 0 Then
-                ReDim spline_length(3 * 3 - 1)
+                ReDim splinePoints(3 * 3 - 1)
 
                 point_kopf_in = getPoint(richtungsArray, gear.FL1array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(0) = point_kopf_in(0)
-                spline_length(1) = point_kopf_in(1)
-                spline_length(2) = point_kopf_in(2)
+                splinePoints(0) = point_kopf_in(0)
+                splinePoints(1) = point_kopf_in(1)
+                splinePoints(2) = point_kopf_in(2)
                 point_kopf_in = getPoint(richtungsArray, New Point3D(0, gear.FL1array(0).y * 1.1, 0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(3) = point_kopf_in(0)
-                spline_length(4) = point_kopf_in(1)
-                spline_length(5) = point_kopf_in(2)
+                splinePoints(3) = point_kopf_in(0)
+                splinePoints(4) = point_kopf_in(1)
+                splinePoints(5) = point_kopf_in(2)
                 point_kopf_in = getPoint(richtungsArray, gear.FL2array(gear.FL2length - 1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(6) = point_kopf_in(0)
-                spline_length(7) = point_kopf_in(1)
-                spline_length(8) = point_kopf_in(2)
-                skSpline_length(5) = part.CreateSpline(spline_length)
+                splinePoints(6) = point_kopf_in(0)
+                splinePoints(7) = point_kopf_in(1)
+                splinePoints(8) = point_kopf_in(2)
+                skSplines(5) = part.CreateSpline(splinePoints)
             Else
-                ReDim spline_length(5)
+                ReDim splinePoints(5)
                 'kopf 2
                 point_kopf_in = getPoint(richtungsArray, gear.FL2array(gear.FL2length - 1), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(0) = point_kopf_in(0)
-                spline_length(1) = point_kopf_in(1)
-                spline_length(2) = point_kopf_in(2)
+                splinePoints(0) = point_kopf_in(0)
+                splinePoints(1) = point_kopf_in(1)
+                splinePoints(2) = point_kopf_in(2)
                 point_kopf_in = getPoint(richtungsArray, gear.FL1array(0), auslauf, helPitch, richtung, prozent, anfang, isFace, ursprung, rootX, rootY)
-                spline_length(3) = point_kopf_in(0)
-                spline_length(4) = point_kopf_in(1)
-                spline_length(5) = point_kopf_in(2)
-                skSpline_length(5) = part.CreateSpline(spline_length)
+                splinePoints(3) = point_kopf_in(0)
+                splinePoints(4) = point_kopf_in(1)
+                splinePoints(5) = point_kopf_in(2)
+                skSplines(5) = part.CreateSpline(splinePoints)
             End If
         End If
 
@@ -460,9 +460,9 @@ Module OffsetSplines
         ' The plane passes through both ends of spline 5 and the middle point of spline 2. Spline
         ' 5 is assigned in every branch above, so its end points always exist. GetPointCount / 2
         ' is a Double and is rounded when used as the index.
-        skSpline_length(5).GetPoints2(skSpline_length(5).GetPointCount - 1).Select4(True, skSelect)
-        skSpline_length(5).GetPoints2(0).Select4(True, skSelect)
-        skSpline_length(2).GetPoints2(skSpline_length(2).GetPointCount / 2).Select4(True, skSelect)
+        skSplines(5).GetPoints2(skSplines(5).GetPointCount - 1).Select4(True, skSelect)
+        skSplines(5).GetPoints2(0).Select4(True, skSelect)
+        skSplines(2).GetPoints2(skSplines(2).GetPointCount / 2).Select4(True, skSelect)
         selectedPlaneName = part.CreatePlaneThru3Points3(True).name
 
 
@@ -480,8 +480,8 @@ Module OffsetSplines
         ' Appends every spline that was created to the selection; slots 0 and 4 are Nothing
         ' without gear.KK.
         For spline_indexInt = 0 To 5
-            If Not (skSpline_length(spline_indexInt) Is Nothing) Then
-                skSpline_length(spline_indexInt).Select4(True, skSelect)
+            If Not (skSplines(spline_indexInt) Is Nothing) Then
+                skSplines(spline_indexInt).Select4(True, skSelect)
             End If
         Next
 
