@@ -147,14 +147,14 @@ Module OffsetSplines
         y_neu = point_out(richtungsArray(1))
         z_neu = point_out(richtungsArray(2))
 
-        Dim _ascInt As Integer
+        Dim stepIndex As Integer
         ' Travel in thousandths, the same step size as the path points in the Spiral subs. CInt
         ' rounds to the nearest integer, with halves going to even, so the Floor that follows
-        ' changes nothing. The angle 360 / (helPitch * 1000) * _ascInt degrees is the helix angle
+        ' changes nothing. The angle 360 / (helPitch * 1000) * stepIndex degrees is the helix angle
         ' of that step. Example: helPitch 0.1 gives 3.6 degrees per step, so 20 steps give 72
         ' degrees, matching the continuous angle above.
-        _ascInt = CInt((auslauf + prozent * fraeserRadius) * 1000)
-        _ascInt = Convert.ToInt32(Math.Floor(_ascInt))
+        stepIndex = CInt((auslauf + prozent * fraeserRadius) * 1000)
+        stepIndex = Convert.ToInt32(Math.Floor(stepIndex))
         ' schraegungsrichtung_z equals gear.schraegungsrichtung exactly when richtung is 1. So the
         ' four branches reduce to this: subtract the offset when richtung is 1, add it otherwise.
         If schraegungsrichtung_z Then
@@ -176,57 +176,57 @@ Module OffsetSplines
         ' same flags.
         If richtungsArray(0) = 0 Then
             If schraegungsrichtung_z Then
-                point_out(richtungsArray(1)) = y_neu + (x2 * Cos(360 / (helPitch * 1000) * _ascInt * PI / 180))
-                point_out(richtungsArray(2)) = z_neu - (x2 * Sin(360 / (helPitch * 1000) * _ascInt * PI / 180))
+                point_out(richtungsArray(1)) = y_neu + (x2 * Cos(360 / (helPitch * 1000) * stepIndex * PI / 180))
+                point_out(richtungsArray(2)) = z_neu - (x2 * Sin(360 / (helPitch * 1000) * stepIndex * PI / 180))
             Else
-                point_out(richtungsArray(1)) = y_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
-                point_out(richtungsArray(2)) = z_neu - (x2 * Sin(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
+                point_out(richtungsArray(1)) = y_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
+                point_out(richtungsArray(2)) = z_neu - (x2 * Sin(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
             End If
         ElseIf richtungsArray(0) = 1 Then
             If anfang = True Then
                 If isFace And richtung = -1 Then
                     If schraegungsrichtung_z Then
-                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(360 / (helPitch * 1000) * _ascInt * PI / 180))
-                        point_out(richtungsArray(2)) = z_neu - (x2 * Sin(360 / (helPitch * 1000) * _ascInt * PI / 180))
+                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(360 / (helPitch * 1000) * stepIndex * PI / 180))
+                        point_out(richtungsArray(2)) = z_neu - (x2 * Sin(360 / (helPitch * 1000) * stepIndex * PI / 180))
                     Else
-                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
-                        point_out(richtungsArray(2)) = (z_neu - (x2 * Sin(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180))))
+                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
+                        point_out(richtungsArray(2)) = (z_neu - (x2 * Sin(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180))))
                     End If
                 Else
                     If schraegungsrichtung_z Then
-                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(360 / (helPitch * 1000) * _ascInt * PI / 180))
-                        point_out(richtungsArray(2)) = z_neu + (x2 * Sin(360 / (helPitch * 1000) * _ascInt * PI / 180))
+                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(360 / (helPitch * 1000) * stepIndex * PI / 180))
+                        point_out(richtungsArray(2)) = z_neu + (x2 * Sin(360 / (helPitch * 1000) * stepIndex * PI / 180))
                     Else
-                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
-                        point_out(richtungsArray(2)) = (z_neu + (x2 * Sin(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180))))
+                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
+                        point_out(richtungsArray(2)) = (z_neu + (x2 * Sin(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180))))
                     End If
                 End If
             Else
                 If isFace And richtung = 1 Then
                     If schraegungsrichtung_z = False Then
-                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
-                        point_out(richtungsArray(2)) = (z_neu - (x2 * Sin(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180))))
+                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
+                        point_out(richtungsArray(2)) = (z_neu - (x2 * Sin(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180))))
                     Else
-                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(360 / (helPitch * 1000) * _ascInt * PI / 180))
-                        point_out(richtungsArray(2)) = (z_neu - (x2 * Sin(360 / (helPitch * 1000) * _ascInt * PI / 180)))
+                        point_out(richtungsArray(1)) = y_neu + (x2 * Cos(360 / (helPitch * 1000) * stepIndex * PI / 180))
+                        point_out(richtungsArray(2)) = (z_neu - (x2 * Sin(360 / (helPitch * 1000) * stepIndex * PI / 180)))
                     End If
                 Else
                     If schraegungsrichtung_z = False Then
-                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
-                        point_out(richtungsArray(2)) = (z_neu + (x2 * Sin(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180))))
+                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
+                        point_out(richtungsArray(2)) = (z_neu + (x2 * Sin(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180))))
                     Else
-                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(360 / (helPitch * 1000) * _ascInt * PI / 180))
-                        point_out(richtungsArray(2)) = (z_neu + (x2 * Sin(360 / (helPitch * 1000) * _ascInt * PI / 180)))
+                        point_out(richtungsArray(1)) = y_neu - (x2 * Cos(360 / (helPitch * 1000) * stepIndex * PI / 180))
+                        point_out(richtungsArray(2)) = (z_neu + (x2 * Sin(360 / (helPitch * 1000) * stepIndex * PI / 180)))
                     End If
                 End If
             End If
         ElseIf richtungsArray(0) = 2 Then
             If schraegungsrichtung_z Then
-                point_out(richtungsArray(1)) = y_neu + (x2 * Sin(360 / (helPitch * 1000) * _ascInt * PI / 180))
-                point_out(richtungsArray(2)) = z_neu + (x2 * Cos(360 / (helPitch * 1000) * _ascInt * PI / 180))
+                point_out(richtungsArray(1)) = y_neu + (x2 * Sin(360 / (helPitch * 1000) * stepIndex * PI / 180))
+                point_out(richtungsArray(2)) = z_neu + (x2 * Cos(360 / (helPitch * 1000) * stepIndex * PI / 180))
             Else
-                point_out(richtungsArray(1)) = y_neu + (x2 * Sin(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
-                point_out(richtungsArray(2)) = z_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * _ascInt) * PI / 180)))
+                point_out(richtungsArray(1)) = y_neu + (x2 * Sin(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
+                point_out(richtungsArray(2)) = z_neu + (x2 * Cos(((-1) * (360 / (helPitch * 1000) * stepIndex) * PI / 180)))
             End If
         End If
 
@@ -536,15 +536,15 @@ Module OffsetSplines
             radius_innen = (breite + auslauf) / cWinkel
 
             ' Example: breite 0.02 and auslauf 0.005 give CInt(25) + 1 = 26 points, indices 0 to
-            ' 25, with the run-out ending at index _ascInt = 5.
+            ' 25, with the run-out ending at index roundingStart = 5.
             spline_anzahl = CInt((breite + auslauf) * 1000)
             spline_anzahl = Convert.ToInt32(Math.Floor(spline_anzahl) + 1)
             ReDim pfadArray(spline_anzahl - 1, 2)
 
-            Dim _ascInt As Integer
-            _ascInt = Convert.ToInt32(Math.Floor(auslauf * 1000))
+            Dim roundingStart As Integer
+            roundingStart = Convert.ToInt32(Math.Floor(auslauf * 1000))
             If schraegungsrichtung_z Then
-                For i = 0 To _ascInt - 1
+                For i = 0 To roundingStart - 1
                     ' As in getPoint, radius_innen is helPitch / 2. So the axial coordinate is i /
                     ' 1000 * richtung, and Sin(winkel_innen * PI) makes one turn per helPitch.
                     winkel_innen = 1 / radius_innen * i / 1000
@@ -553,15 +553,15 @@ Module OffsetSplines
                     pfadArray(i, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
                 Next
 
-                ' The point at _ascInt and the last point are placed at the exact lengths auslauf
+                ' The point at roundingStart and the last point are placed at the exact lengths auslauf
                 ' and auslauf + breite, not at i / 1000. This keeps the ends right when those
                 ' lengths are not whole thousandths.
                 winkel_innen = 1 / radius_innen * auslauf
-                pfadArray(_ascInt, richtungsArray(0)) = radius_innen * winkel_innen * richtung
-                pfadArray(_ascInt, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
-                pfadArray(_ascInt, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
+                pfadArray(roundingStart, richtungsArray(0)) = radius_innen * winkel_innen * richtung
+                pfadArray(roundingStart, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
+                pfadArray(roundingStart, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
 
-                For i = _ascInt + 1 To spline_anzahl - 2
+                For i = roundingStart + 1 To spline_anzahl - 2
                     winkel_innen = 1 / radius_innen * i / 1000
                     pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                     pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
@@ -576,7 +576,7 @@ Module OffsetSplines
             Else
 
                 ' Opposite hand: the component on axis 1 is negated.
-                For i = 0 To _ascInt - 1
+                For i = 0 To roundingStart - 1
                     winkel_innen = 1 / radius_innen * i / 1000
                     pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                     pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
@@ -585,11 +585,11 @@ Module OffsetSplines
                 Next
 
                 winkel_innen = 1 / radius_innen * auslauf
-                pfadArray(_ascInt, richtungsArray(0)) = radius_innen * winkel_innen * richtung
-                pfadArray(_ascInt, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
-                pfadArray(_ascInt, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
+                pfadArray(roundingStart, richtungsArray(0)) = radius_innen * winkel_innen * richtung
+                pfadArray(roundingStart, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
+                pfadArray(roundingStart, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
 
-                For i = _ascInt + 1 To spline_anzahl - 2
+                For i = roundingStart + 1 To spline_anzahl - 2
                     winkel_innen = 1 / radius_innen * i / 1000
                     pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                     pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
@@ -627,13 +627,13 @@ Module OffsetSplines
                 End If
             End If
 
-            ' Corner rounding over the last breite. With d = (i - _ascInt) / 1000, capped at
+            ' Corner rounding over the last breite. With d = (i - roundingStart) / 1000, capped at
             ' breite, the offset is breite - Sqrt(breite² - d²), which traces a quarter circle of
             ' radius breite. Example: breite 0.02 and d 0.012 give a root of 0.016 and an offset
             ' of 0.004; at d = breite the offset equals breite. The direction uses the helix angle
-            ' of step i, 360 / (helPitch * 1000) * i degrees, as getPoint does with _ascInt.
-            For i = _ascInt To spline_anzahl - 1
-                winkel_goerad = (i - _ascInt) / 1000
+            ' of step i, 360 / (helPitch * 1000) * i degrees, as getPoint does with stepIndex.
+            For i = roundingStart To spline_anzahl - 1
+                winkel_goerad = (i - roundingStart) / 1000
                 If winkel_goerad > breite Then
                     winkel_goerad = breite
                 End If
@@ -829,15 +829,15 @@ Module OffsetSplines
         radius_innen = (breite + ZahnBreite) / cWinkel
 
         ' Counted as in the start sub: breite + ZahnBreite in thousandths, plus one. The straight
-        ' part ends at index _ascInt = Floor(ZahnBreite * 1000).
+        ' part ends at index roundingStart = Floor(ZahnBreite * 1000).
         spline_anzahl = CInt((breite + ZahnBreite) * 1000)
         spline_anzahl = Convert.ToInt32(Math.Floor(spline_anzahl) + 1)
         ReDim pfadArray(spline_anzahl - 1, 2)
 
-        Dim _ascInt As Integer
-        _ascInt = Convert.ToInt32(Math.Floor(ZahnBreite * 1000))
+        Dim roundingStart As Integer
+        roundingStart = Convert.ToInt32(Math.Floor(ZahnBreite * 1000))
         If schraegungsrichtung_z Then
-            For i = 0 To _ascInt - 1
+            For i = 0 To roundingStart - 1
                 winkel_innen = 1 / radius_innen * i / 1000
                 pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                 pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
@@ -845,11 +845,11 @@ Module OffsetSplines
             Next
 
             winkel_innen = 1 / radius_innen * ZahnBreite
-            pfadArray(_ascInt, richtungsArray(0)) = radius_innen * winkel_innen * richtung
-            pfadArray(_ascInt, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
-            pfadArray(_ascInt, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
+            pfadArray(roundingStart, richtungsArray(0)) = radius_innen * winkel_innen * richtung
+            pfadArray(roundingStart, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
+            pfadArray(roundingStart, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
 
-            For i = _ascInt + 1 To spline_anzahl - 2
+            For i = roundingStart + 1 To spline_anzahl - 2
                 winkel_innen = 1 / radius_innen * i / 1000
                 pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                 pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI)) * -1
@@ -863,7 +863,7 @@ Module OffsetSplines
 
         Else
 
-            For i = 0 To _ascInt - 1
+            For i = 0 To roundingStart - 1
                 winkel_innen = 1 / radius_innen * i / 1000
                 pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                 pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
@@ -872,12 +872,12 @@ Module OffsetSplines
             Next
 
             winkel_innen = 1 / radius_innen * ZahnBreite
-            pfadArray(_ascInt, richtungsArray(0)) = radius_innen * winkel_innen * richtung
-            pfadArray(_ascInt, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
-            pfadArray(_ascInt, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
+            pfadArray(roundingStart, richtungsArray(0)) = radius_innen * winkel_innen * richtung
+            pfadArray(roundingStart, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
+            pfadArray(roundingStart, richtungsArray(2)) = radius * Cos(winkel_innen * PI)
 
 
-            For i = _ascInt + 1 To spline_anzahl - 2
+            For i = roundingStart + 1 To spline_anzahl - 2
                 winkel_innen = 1 / radius_innen * i / 1000
                 pfadArray(i, richtungsArray(0)) = radius_innen * winkel_innen * richtung
                 pfadArray(i, richtungsArray(1)) = (radius * Sin(winkel_innen * PI))
@@ -917,8 +917,8 @@ Module OffsetSplines
             End If
         End If
 
-        For i = _ascInt To spline_anzahl - 1
-            winkel_goerad = (i - _ascInt) / 1000
+        For i = roundingStart To spline_anzahl - 1
+            winkel_goerad = (i - roundingStart) / 1000
             If winkel_goerad > breite Then
                 winkel_goerad = breite
             End If
