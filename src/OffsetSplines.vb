@@ -513,8 +513,8 @@ Module OffsetSplines
         Dim radius_innen As Double
         Dim cWinkel As Double
         Dim winkel_innen As Double
-        Dim winkel_goerad As Double
-        Dim winkel_radians As Double
+        Dim abstand As Double
+        Dim versatz As Double
         Dim y_temp As Double
         Dim z_temp As Double
         Dim spline_anzahl As Integer
@@ -633,45 +633,45 @@ Module OffsetSplines
             ' of 0.004; at d = breite the offset equals breite. The direction uses the helix angle
             ' of step i, 360 / (helPitch * 1000) * i degrees, as getPoint does with stepIndex.
             For i = roundingStart To spline_anzahl - 1
-                winkel_goerad = (i - roundingStart) / 1000
-                If winkel_goerad > breite Then
-                    winkel_goerad = breite
+                abstand = (i - roundingStart) / 1000
+                If abstand > breite Then
+                    abstand = breite
                 End If
-                winkel_radians = Sqrt(breite * breite - winkel_goerad * winkel_goerad)
-                winkel_radians = breite - winkel_radians
+                versatz = Sqrt(breite * breite - abstand * abstand)
+                versatz = breite - versatz
                 If richtungsArray(0) = 0 Then
                     If schraegungsrichtung_z Then
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                     Else
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
                     End If
                 ElseIf richtungsArray(0) = 1 Then
                     If isFace And richtung = -1 Then
                         If schraegungsrichtung_z Then
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                         Else
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) - (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
                         End If
                     Else
                         If schraegungsrichtung_z Then
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                         Else
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
                         End If
                     End If
                 ElseIf richtungsArray(0) = 2 Then
                     If schraegungsrichtung_z Then
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
                     Else
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
                     End If
                 End If
             Next
@@ -741,54 +741,54 @@ Module OffsetSplines
             End If
 
             For i = 0 To spline_anzahl - 1
-                winkel_goerad = i / 1000
-                If winkel_goerad > breite Then
-                    winkel_goerad = breite
+                abstand = i / 1000
+                If abstand > breite Then
+                    abstand = breite
                 End If
-                winkel_radians = Sqrt(breite * breite - winkel_goerad * winkel_goerad)
-                winkel_radians = breite - winkel_radians
+                versatz = Sqrt(breite * breite - abstand * abstand)
+                versatz = breite - versatz
                 If richtungsArray(0) = 0 Then
                     If schraegungsrichtung_z Then
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                     Else
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
                     End If
                 ElseIf richtungsArray(0) = 1 Then
                     If isFace And richtung = -1 Then
                         If schraegungsrichtung_z Then
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                         Else
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) - (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
                         End If
                     Else
                         If schraegungsrichtung_z Then
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                         Else
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                            pfadArray(i, richtungsArray(2)) = (pfadArray(i, richtungsArray(2)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180))))
                         End If
                     End If
                 ElseIf richtungsArray(0) = 2 Then
                     If schraegungsrichtung = True Then
                         If schraegungsrichtung_z Then
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
                         Else
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
                         End If
                     Else
                         If schraegungsrichtung_z Then
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
                         Else
-                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
-                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
+                            pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
+                            pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i * PI / 180))))
                         End If
                     End If
                 End If
@@ -810,8 +810,8 @@ Module OffsetSplines
         Dim radius_innen As Double
         Dim cWinkel As Double
         Dim winkel_innen As Double
-        Dim winkel_goerad As Double
-        Dim winkel_radians As Double
+        Dim abstand As Double
+        Dim versatz As Double
         Dim y_temp As Double
         Dim z_temp As Double
         Dim spline_anzahl As Integer
@@ -918,45 +918,45 @@ Module OffsetSplines
         End If
 
         For i = roundingStart To spline_anzahl - 1
-            winkel_goerad = (i - roundingStart) / 1000
-            If winkel_goerad > breite Then
-                winkel_goerad = breite
+            abstand = (i - roundingStart) / 1000
+            If abstand > breite Then
+                abstand = breite
             End If
-            winkel_radians = Sqrt(breite * breite - winkel_goerad * winkel_goerad)
-            winkel_radians = breite - winkel_radians
+            versatz = Sqrt(breite * breite - abstand * abstand)
+            versatz = breite - versatz
             If richtungsArray(0) = 0 Then
                 If schraegungsrichtung_z Then
-                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
                 Else
-                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                 End If
             ElseIf richtungsArray(0) = 1 Then
                 If isFace And richtung = 1 Then
                     If schraegungsrichtung_z Then
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
                     Else
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) - (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                     End If
                 Else
                     If schraegungsrichtung_z Then
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
                     Else
-                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
-                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) - (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                        pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
                     End If
                 End If
             ElseIf richtungsArray(0) = 2 Then
                 If schraegungsrichtung_z Then
-                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
-                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
+                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(((-1) * (360 / (helPitch * 1000) * i) * PI / 180)))
                 Else
-                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (winkel_radians * Sin(360 / (helPitch * 1000) * i * PI / 180))
-                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (winkel_radians * Cos(360 / (helPitch * 1000) * i * PI / 180))
+                    pfadArray(i, richtungsArray(1)) = pfadArray(i, richtungsArray(1)) + (versatz * Sin(360 / (helPitch * 1000) * i * PI / 180))
+                    pfadArray(i, richtungsArray(2)) = pfadArray(i, richtungsArray(2)) + (versatz * Cos(360 / (helPitch * 1000) * i * PI / 180))
                 End If
             End If
         Next
