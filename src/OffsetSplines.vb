@@ -472,7 +472,7 @@ Module OffsetSplines
         ' Selects the new plane by name so InsertSketch opens a sketch on it; that open sketch
         ' becomes the return value. selectionMark is never assigned in this function, so
         ' the selection mark passed is 0.
-        part.Extension.SelectByID2(selectedPlaneName, "PLANE", 0, 0, 0, False, selectionMark, dim_callout1, 0)
+        part.Extension.SelectByID2(selectedPlaneName, "PLANE", 0, 0, 0, False, selectionMark, dim_callout1, swSelectOption_e.swSelectOptionDefault)
         part.SketchManager.InsertSketch(True)
         profilErzeugenFraeser = part.GetActiveSketch2
 
@@ -494,7 +494,7 @@ Module OffsetSplines
         part.ClearSelection2(True)
         ' The 3D sketch is selected by name only after the plane sketch is closed. It is then
         ' suppressed, so only the converted profile stays active.
-        part.Extension.SelectByID2(sketchBasic.name, "SKETCH", 0, 0, 0, False, 0, Nothing, 0)
+        part.Extension.SelectByID2(sketchBasic.name, "SKETCH", 0, 0, 0, False, 0, Nothing, swSelectOption_e.swSelectOptionDefault)
 
         part.EditSuppress2()
 
