@@ -72,7 +72,7 @@ Partial Module SW
         ' leads to a new part from the default part template. When the part is reused,
         ' fileLocation stays "".
         If Not Part Is Nothing Then
-            If Part.GetType = 1 Then
+            If Part.GetType = swDocumentTypes_e.swDocPART Then
                 SelectionMgr = Part.SelectionManager
                 If Not CType(Part.GetBodies2(swBodyType_e.swAllBodies, True), Object()) Is Nothing Then
                     fileLocation = SWApp.GetUserPreferenceStringValue(swUserPreferenceStringValue_e.swDefaultTemplatePart)
@@ -99,7 +99,7 @@ Partial Module SW
         swModelView = Part.ActiveView
 
         '''check the up axis orientation of the view (prerequisite)
-        If Not swModelView.UpAxisFlyout = 0 Then
+        If Not swModelView.UpAxisFlyout = swUpAxisFlyout_e.swUpAxisFlyout_Y Then
             MsgBox(lang.getText("msg_wrong_axis_orientation"), Title:=msgboxHeadline)
             Setpreftoggle()
             Return

@@ -79,7 +79,7 @@ Partial Module SW
         swModelView = swModel.ActiveView
         ' The sketch coordinates assume the default up axis, so any other setting stops the
         ' routine before anything is built.
-        If swModelView.UpAxisFlyout <> 0 Then
+        If swModelView.UpAxisFlyout <> swUpAxisFlyout_e.swUpAxisFlyout_Y Then
             MsgBox(lang.getText("msg_wrong_axis_orientation"), , msgboxHeadline)
             Setpreftoggle()
             Exit Sub

@@ -76,7 +76,7 @@ Partial Module SW
         Loop While status = True 'Solange wiederholen bis freie Feature Nummer
 
 
-        swAttribute = myAttributeDef.CreateInstance5(part, swFeat, attName, 0, 2)
+        swAttribute = myAttributeDef.CreateInstance5(part, swFeat, attName, 0, swInConfigurationOpts_e.swAllConfiguration)
         ' Only a warning; the method does not stop here.
         If swAttribute Is Nothing Then
             MsgBox(lang.getText("err_Attr_not_defined"), MsgBoxStyle.OkOnly, msgboxHeadline)
