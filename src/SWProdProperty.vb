@@ -60,22 +60,22 @@ Partial Module SW
 
     End Sub
 
-    Private Sub Settgltempaxis(ByRef Part1 As Object)
+    Private Sub Settgltempaxis(ByRef part As Object)
         'v 6
-        If Not Part1 Is Nothing Then
+        If Not part Is Nothing Then
             ' Saves the user's setting in a module field so Setbacktgltempaxis can restore it. A
             ' second call before the restore would overwrite it with True.
-            swDisplayTemporaryAxestoggle = Part1.GetUserPreferenceToggle(swUserPreferenceToggle_e.swDisplayTemporaryAxes)
-            Part1.SetUserPreferenceToggle(swUserPreferenceToggle_e.swDisplayTemporaryAxes, True)
+            swDisplayTemporaryAxestoggle = part.GetUserPreferenceToggle(swUserPreferenceToggle_e.swDisplayTemporaryAxes)
+            part.SetUserPreferenceToggle(swUserPreferenceToggle_e.swDisplayTemporaryAxes, True)
         End If
     End Sub
-    Private Sub Setbacktgltempaxis(ByRef Part1 As ModelDoc2)
+    Private Sub Setbacktgltempaxis(ByRef part As ModelDoc2)
         'v 6
-        If Not Part1 Is Nothing Then
-            Part1.SetUserPreferenceToggle(swUserPreferenceToggle_e.swDisplayTemporaryAxes, swDisplayTemporaryAxestoggle)
+        If Not part Is Nothing Then
+            part.SetUserPreferenceToggle(swUserPreferenceToggle_e.swDisplayTemporaryAxes, swDisplayTemporaryAxestoggle)
         End If
     End Sub
-    Private Function Getaxis(ByRef Part1 As ModelDoc2, ByRef plane1 As String, ByRef plane2 As String) As Object
+    Private Function Getaxis(ByRef part As ModelDoc2, ByRef plane1 As String, ByRef plane2 As String) As Object
         Dim l As Integer
         Getaxis = Nothing
 
@@ -84,15 +84,15 @@ Partial Module SW
 
         Getaxis = Nothing
 
-        Part1.Extension.SelectByID2(plane1, "PLANE", 0, 0, 0, False, l, Nothing, 0)
+        part.Extension.SelectByID2(plane1, "PLANE", 0, 0, 0, False, l, Nothing, 0)
         ' Append is True so both planes stay selected, and InsertAxis2 builds the axis from them.
-        Part1.Extension.SelectByID2(plane2, "PLANE", 0, 0, 0, True, l, Nothing, 0)
+        part.Extension.SelectByID2(plane2, "PLANE", 0, 0, 0, True, l, Nothing, 0)
 
         '@ Insert reference axis
 
         'v 5
-        If Part1.InsertAxis2(True) Then
-            swFeat = Part1.FirstFeature
+        If part.InsertAxis2(True) Then
+            swFeat = part.FirstFeature
             ' The last feature before the rollback bar is taken to be the axis just inserted.
             While Not swFeat Is Nothing
                 If swFeat.IsRolledBack = True Then
