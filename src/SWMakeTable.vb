@@ -15,10 +15,10 @@ Partial Module SW
     ''' logo image. Any error is shown in a message box, and rows already inserted up to that point
     ''' remain in the drawing.
     ''' </summary>
-    Private Sub MakeTable(ByRef drawdrawing As DrawingDoc, ByRef x As Double, ByRef y As Double, ByRef typ As Integer, ByRef templateFileName As String)
+    Private Sub MakeTable(ByRef drawing As DrawingDoc, ByRef x As Double, ByRef y As Double, ByRef typ As Integer, ByRef templateFileName As String)
         Dim rowNumber, cell, insertCount As Integer
-        Dim showheadline, usingUserStyle, xToleranceValue As Boolean
-        Dim tolerancename, styleFile, styleName, filename As String
+        Dim showheadline, usingUserStyle, hasHeaderRow As Boolean
+        Dim valueName, styleFile, styleName, filename As String
         Dim headlineValue As String = ""
         Dim headlineFont, borderwidth, gridwidth As Integer
         Dim version, defaultsize As Double
@@ -27,9 +27,9 @@ Partial Module SW
         Dim attributes As XmlAttribute = Nothing
         Dim tableFontNode As XmlNode
         Dim tableTypeNodes As XmlNodeList
-        Dim tableTypeNode, tableNode, rowNode, cellNode, columnNode1, styletype As XmlNode
+        Dim tableTypeNode, tableNode, rowNode, cellNode, columnNode1, insertRowNode As XmlNode
         Dim fontNode As XmlNode = Nothing
-        Dim styleformat, memostype As String
+        Dim styleformat, cellType As String
         Dim columnList As List(Of XmlNode) = Nothing
         Dim rowList As List(Of XmlNode) = Nothing
         Dim cellList As List(Of XmlNode) = Nothing
@@ -43,7 +43,7 @@ Partial Module SW
         Dim tableheadlinejustification As swTextJustification_e = swTextJustification_e.swTextJustificationNone
         Dim sketchPic As SketchPicture = Nothing
         Dim image As String = ""
-        Dim nullvalue As String
+        Dim cellValue As String
         Dim usePointFont As Boolean
         Dim colFontIDList As String
         Dim rowID As Integer
@@ -63,7 +63,7 @@ Partial Module SW
 
         Dim rowheight As Double = 0
         Dim tablewidth As Double
-        Dim tableheight As Double = 0
+        Dim insertRowHeight As Double = 0
         Dim picheight As Double = 0
         Dim cellnodeheight As Double
         Dim picwidth As Double = 0
@@ -202,8 +202,8 @@ Partial Module SW
                                                         ElseIf headlinetextstyle = "text" Then
                                                             headlineValue = tableNode.Attributes.GetNamedItem("value").Value
                                                         ElseIf headlinetextstyle = "xpath" Then
-                                                            tolerancename = ReplaceControlCharacter(tableNode.Attributes.GetNamedItem("value").Value, typ)
-                                                            headlineValue = GetValueFromXpath(xPathNavigator, tolerancename)
+                                                            valueName = ReplaceControlCharacter(tableNode.Attributes.GetNamedItem("value").Value, typ)
+                                                            headlineValue = GetValueFromXpath(xPathNavigator, valueName)
                                                         Else
                                                             headlineValue = tableNode.Attributes.GetNamedItem("value").Value
                                                         End If
@@ -281,8 +281,8 @@ Partial Module SW
                     If System.IO.File.Exists(filename + image) Then
                         ' InsertSketch(True) toggles sketch editing. The picture is inserted
                         ' between the two calls, and the second call closes the sketch again.
-                        drawdrawing.SketchManager.InsertSketch(True)
-                        sketchPic = drawdrawing.SketchManager.InsertSketchPicture2((filename + image), False)
+                        drawing.SketchManager.InsertSketch(True)
+                        sketchPic = drawing.SketchManager.InsertSketchPicture2((filename + image), False)
                         ' If either dimension is zero, both are read back from the picture, so
                         ' that the placement below uses its real size.
                         If ((picwidth = 0) Or (picheight = 0)) Then
@@ -290,7 +290,7 @@ Partial Module SW
                         Else
                             sketchPic.SetSize(picwidth, picheight, True)
                         End If
-                        drawdrawing.SketchManager.InsertSketch(True)
+                        drawing.SketchManager.InsertSketch(True)
                     End If
                 End If
 
@@ -301,11 +301,11 @@ Partial Module SW
                 Dim columncount1 = 0
                 If columnList IsNot Nothing Then
                     insertCount = 0
-                    xToleranceValue = False
+                    hasHeaderRow = False
                     For Each columnNode1 In columnList
                         If columnNode1.Name = "COLUMN" Then
                             If columnNode1.Attributes.GetNamedItem("visible").Value Then
-                                If (columnNode1.Attributes.GetNamedItem("header").Value <> "") And Not (xToleranceValue) Then xToleranceValue = True
+                                If (columnNode1.Attributes.GetNamedItem("header").Value <> "") And Not (hasHeaderRow) Then hasHeaderRow = True
                                 tablewidth = tablewidth + (Val(columnNode1.Attributes.GetNamedItem("width").Value)) / 1000
                             Else
                                 contentHidden.Add(columnNode1.Attributes.GetNamedItem("id").Value)
@@ -395,13 +395,13 @@ Partial Module SW
                         tableShift = 0
                 End Select
 
-                If xToleranceValue Then
+                If hasHeaderRow Then
                     ' Each visible INSERT gets one row, plus one row when a header row is needed.
                     ' When the title is shown it uses row 0, so every later row is written at
                     ' offset cell.
-                    tbkTable = drawdrawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount + 1, columncount1)
+                    tbkTable = drawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount + 1, columncount1)
                 Else
-                    tbkTable = drawdrawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount, columncount1)
+                    tbkTable = drawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount, columncount1)
                 End If
 
                 tbkTable.BorderLineWeight = borderwidth
@@ -447,7 +447,7 @@ Partial Module SW
                     cell = 1
                 End If
 
-                If xToleranceValue Then
+                If hasHeaderRow Then
                     'txt-Feld bestimmen
                     attributes = styleXcolumnNode.Attributes.GetNamedItem("headerRow")
                     If attributes Is Nothing Then
@@ -560,7 +560,7 @@ Partial Module SW
 
                     rowNumber = Convert.ToInt32(tableNode.Attributes.GetNamedItem("row").Value)
 
-                    styletype = rowNode
+                    insertRowNode = rowNode
 
                     ' The ROW references a CELL entry, and that CELL supplies both the per-column
                     ' font ids and the merge spec for the row.
@@ -623,21 +623,21 @@ Partial Module SW
                         If version <= 1 Then
                             j = Convert.ToInt16(columnNameList(iCol).Attributes.GetNamedItem("id").Value)
                             j = j + 1
-                            tolerancename = "col" & CStr(j)
-                            nullvalue = tableNode.Attributes.GetNamedItem(tolerancename).Value
+                            valueName = "col" & CStr(j)
+                            cellValue = tableNode.Attributes.GetNamedItem(valueName).Value
 
-                            Select Case tolerancename
+                            Select Case valueName
                                 Case "col1"
-                                    If (nullvalue <> "") Then
-                                        tbkTable.Text(i + cell, 0) = lang.getText(nullvalue)
+                                    If (cellValue <> "") Then
+                                        tbkTable.Text(i + cell, 0) = lang.getText(cellValue)
                                     End If
                                 Case "col2"
-                                    If (nullvalue <> "") Then
-                                        tbkTable.Text(i + cell, 1) = nullvalue
+                                    If (cellValue <> "") Then
+                                        tbkTable.Text(i + cell, 1) = cellValue
                                     End If
                                 Case Else
-                                    If (nullvalue <> "") Then
-                                        tbkTable.Text(i + cell, j - 1) = GetTableData(nullvalue, typ)
+                                    If (cellValue <> "") Then
+                                        tbkTable.Text(i + cell, j - 1) = GetTableData(cellValue, typ)
                                     End If
                             End Select
                         Else
@@ -648,7 +648,7 @@ Partial Module SW
                             ' column on both paths.
                             cellNode = tableNode.ChildNodes.Item(iCol)
                             If cellNode IsNot Nothing Then
-                                memostype = cellNode.Attributes.GetNamedItem("type").Value
+                                cellType = cellNode.Attributes.GetNamedItem("type").Value
                                 styleXCellFormatNode = cellNode.Attributes.GetNamedItem("format")
                                 If styleXCellFormatNode IsNot Nothing Then
                                     format1 = styleXCellFormatNode.Value
@@ -656,28 +656,28 @@ Partial Module SW
                                     format1 = ""
                                 End If
 
-                                If memostype = "lang" Then
-                                    nullvalue = lang.getText(cellNode.Attributes.GetNamedItem("value").Value)
-                                ElseIf memostype = "text" Then
-                                    nullvalue = cellNode.Attributes.GetNamedItem("value").Value
-                                ElseIf memostype = "xpath" Then
-                                    tolerancename = ReplaceControlCharacter(cellNode.Attributes.GetNamedItem("value").Value, typ)
-                                    nullvalue = GetValueFromXpath(xPathNavigator, tolerancename)
+                                If cellType = "lang" Then
+                                    cellValue = lang.getText(cellNode.Attributes.GetNamedItem("value").Value)
+                                ElseIf cellType = "text" Then
+                                    cellValue = cellNode.Attributes.GetNamedItem("value").Value
+                                ElseIf cellType = "xpath" Then
+                                    valueName = ReplaceControlCharacter(cellNode.Attributes.GetNamedItem("value").Value, typ)
+                                    cellValue = GetValueFromXpath(xPathNavigator, valueName)
                                     ' The format is applied only when the XPath lookup did not
                                     ' return the "xPathError" marker and the value is numeric. Val
                                     ' parses only "." as a decimal separator, while
                                     ' ToString(format1) formats with the current culture. For
                                     ' example, format "0.00" on 12.3456 gives "12.35" or "12,35".
-                                    If (Not nullvalue.Equals("xPathError")) And (Not format1.Equals("")) Then
-                                        If IsNumeric(nullvalue) And (Not format1.Equals("")) Then
-                                            nullvalue = (Val(Testdezimal(nullvalue))).ToString(format1)
+                                    If (Not cellValue.Equals("xPathError")) And (Not format1.Equals("")) Then
+                                        If IsNumeric(cellValue) And (Not format1.Equals("")) Then
+                                            cellValue = (Val(Testdezimal(cellValue))).ToString(format1)
                                         End If
 
                                     End If
                                 Else
-                                    nullvalue = cellNode.Attributes.GetNamedItem("value").Value
+                                    cellValue = cellNode.Attributes.GetNamedItem("value").Value
                                 End If
-                                tbkTable.Text(i + cell, iCol) = nullvalue
+                                tbkTable.Text(i + cell, iCol) = cellValue
                             End If
                             j = iCol + 1
                         End If
@@ -714,12 +714,12 @@ Partial Module SW
                         Next
                     End If
 
-                    ' styletype keeps the ROW found for this INSERT, since rowNode may be reused.
+                    ' insertRowNode keeps the ROW found for this INSERT, since rowNode may be reused.
                     ' Its height is in millimetres.
-                    tableheight = (Val(styletype.Attributes.GetNamedItem("height").Value)) / 1000
+                    insertRowHeight = (Val(insertRowNode.Attributes.GetNamedItem("height").Value)) / 1000
 
-                    tbkTable.SetRowHeight(i + cell, tableheight, swTableRowColChange_e.swTableRowColChange_TableSizeCanChange)
-                    rowheight = rowheight + tableheight
+                    tbkTable.SetRowHeight(i + cell, insertRowHeight, swTableRowColChange_e.swTableRowColChange_TableSizeCanChange)
+                    rowheight = rowheight + insertRowHeight
 
                 Next
 
