@@ -6,8 +6,8 @@ Namespace SyroTec
 Partial Module SW
 
     Public Sub SaveLinienXMLtoCAD(ByRef SWPart As ModelDoc2, ByRef swFeat As Object, ByRef objXML As System.Xml.XmlDocument)
-        Dim aaa, FeatureData
-        Dim objBox As Object = Nothing
+        Dim swAttrObject, FeatureData
+        Dim objParameter As Object = Nothing
         Dim objSelMgr As SelectionMgr
         Dim strAttrName As String
         Dim boolstatus As Boolean
@@ -29,16 +29,16 @@ Partial Module SW
         Loop Until boolstatus = False
 
         strAttrName = "GALBEDOR_LinienXML"
-        aaa = SWApp.DefineAttribute(strAttrName)
-        boolstatus = aaa.AddParameter("GALBEDOR_Linien", swParamType_e.swParamTypeString, 0, 0)
-        boolstatus = aaa.register
+        swAttrObject = SWApp.DefineAttribute(strAttrName)
+        boolstatus = swAttrObject.AddParameter("GALBEDOR_Linien", swParamType_e.swParamTypeString, 0, 0)
+        boolstatus = swAttrObject.register
         ' A failed registration only shows a message; the code still goes on to create the
         ' instance.
         If Not boolstatus Then
             MsgBox(lang.getText("err_registerAttr"), , msgboxHeadline)
         End If
         ' The attribute instance is attached to swFeat and applies to all configurations.
-        FeatureData = aaa.CreateInstance5(SWPart, swFeat, strFeatureName, 0, swInConfigurationOpts_e.swAllConfiguration)
+        FeatureData = swAttrObject.CreateInstance5(SWPart, swFeat, strFeatureName, 0, swInConfigurationOpts_e.swAllConfiguration)
         If FeatureData Is Nothing Then
             MsgBox(lang.getText("err_Attr_not_defined"), , msgboxHeadline)
         End If
@@ -54,39 +54,39 @@ Partial Module SW
         objSelMgr = SWPart.SelectionManager
         ' Below version 14 GetSelectedObject3 is used; otherwise GetSelectedObject6.
         If Val(sldwversion) < 14 Then
-            aaa = objSelMgr.GetSelectedObject3(1)
+            swAttrObject = objSelMgr.GetSelectedObject3(1)
         Else
-            aaa = objSelMgr.GetSelectedObject6(1, -1)
+            swAttrObject = objSelMgr.GetSelectedObject6(1, -1)
         End If
-        If Not aaa Is Nothing Then FeatureData = aaa.GetSpecificFeature
+        If Not swAttrObject Is Nothing Then FeatureData = swAttrObject.GetSpecificFeature
         ' The XML is written only if the new attribute could be selected; otherwise nothing is
         ' stored.
         If boolstatus Then
             objSelMgr = SWPart.SelectionManager
             If Val(sldwversion) < 14 Then
-                aaa = objSelMgr.GetSelectedObject3(1)
+                swAttrObject = objSelMgr.GetSelectedObject3(1)
             Else
-                aaa = objSelMgr.GetSelectedObject6(1, -1)
+                swAttrObject = objSelMgr.GetSelectedObject6(1, -1)
             End If
-            FeatureData = aaa.GetSpecificFeature
-            objBox = FeatureData.GetParameter("GALBEDOR_Linien")
+            FeatureData = swAttrObject.GetSpecificFeature
+            objParameter = FeatureData.GetParameter("GALBEDOR_Linien")
             ' The whole XML document is kept as one string in the GALBEDOR_Linien parameter.
-            objBox.SetStringValue(objXML.OuterXml)
+            objParameter.SetStringValue(objXML.OuterXml)
         End If
 
         ' Explicit releases keep the add-in from holding SOLIDWORKS COM objects until garbage
         ' collection.
-        If Not aaa Is Nothing Then
-            ReleaseComObject(aaa)
-            aaa = Nothing
+        If Not swAttrObject Is Nothing Then
+            ReleaseComObject(swAttrObject)
+            swAttrObject = Nothing
         End If
         If Not FeatureData Is Nothing Then
             ReleaseComObject(FeatureData)
             FeatureData = Nothing
         End If
-        If Not objBox Is Nothing Then
-            ReleaseComObject(objBox)
-            objBox = Nothing
+        If Not objParameter Is Nothing Then
+            ReleaseComObject(objParameter)
+            objParameter = Nothing
         End If
         If Not objSelMgr Is Nothing Then
             ReleaseComObject(objSelMgr)
@@ -101,7 +101,7 @@ Partial Module SW
         Dim objSelMgr As SelectionMgr = Nothing
         Dim objLine As SketchLine = Nothing
 
-        Dim customTransmission As Boolean = False
+        Dim hasBore As Boolean = False
         Dim intnullContainer As Integer
         '###########################################################################################################################################
         '##########################       Bohrung oder zylindrischer Absatz für Hohlwelle erstellen       ##########################################
@@ -113,7 +113,7 @@ Partial Module SW
             ' hollow segments nothing is cut.
             For j = 0 To shaft.CountHollowSegments - 1
                 If (shaft.GetHollowSegment(j).SegD1 > 0) Or (shaft.GetHollowSegment(j).SegD2 > 0) Then
-                    customTransmission = True
+                    hasBore = True
                 End If
             Next
         End If
@@ -122,7 +122,7 @@ Partial Module SW
         objSelData = objSelMgr.CreateSelectData
         objExt = part.Extension
 
-        If customTransmission Then
+        If hasBore Then
             If Val(SW.sldwversion) < 13 Then
                 objExt.SelectByID(Ebene1, "PLANE", 0, 0, 0, False, intnullContainer, objCallout)
             Else
