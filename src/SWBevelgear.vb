@@ -28,21 +28,21 @@ Partial Module SW
         Dim hauptschneideBodySketch_right(14) As Double
         Dim kopfabrundungBodySketch_right(14) As Double
         Dim bodySketchArray(3) As SldWorks.Sketch
-        Dim kegelAchse As Object
+        Dim cutBlend As Object
         Dim Fertigungsachse As Object
 
         Dim swFeature As SldWorks.Feature = Nothing
 
         Dim numToothCuts As Integer
-        Dim aufnahmebohrungCount As Integer
+        Dim patternCount As Integer
 
         Dim oX As Double
-        Dim swError As Short
-        Dim userIgnoredWarningValue As Boolean
+        Dim searchCount As Short
+        Dim planeFound As Boolean
 
-        Dim Teilname As String = ""
-        Dim Outer_Cone_name As String = ""
-        Dim aufnahmebohrungName As String = ""
+        Dim planename1 As String = ""
+        Dim planename2 As String = ""
+        Dim planename3 As String = ""
 
         Dim messages As New List(Of String)
 
@@ -130,13 +130,13 @@ Partial Module SW
             ' 2 to numToothCuts. For example, toothCount 0 gives 2, and toothCount 40 on a
             ' 25-tooth gear gives 25.
             If Not useToothCount Then
-                aufnahmebohrungCount = numToothCuts
+                patternCount = numToothCuts
             Else
-                aufnahmebohrungCount = toothCount + 1
-                If aufnahmebohrungCount < 2 Then
-                    aufnahmebohrungCount = 2
-                ElseIf aufnahmebohrungCount > numToothCuts Then
-                    aufnahmebohrungCount = numToothCuts
+                patternCount = toothCount + 1
+                If patternCount < 2 Then
+                    patternCount = 2
+                ElseIf patternCount > numToothCuts Then
+                    patternCount = numToothCuts
                 End If
             End If
 
@@ -151,58 +151,58 @@ Partial Module SW
 
             '' Attempt to get first feature
             firstFeature = Part.FirstFeature()
-            swError = 1
-            userIgnoredWarningValue = False
+            searchCount = 1
+            planeFound = False
 
-            Do While (Not userIgnoredWarningValue) And (swError < 30)
+            Do While (Not planeFound) And (searchCount < 30)
                 '' First feature returns standard ref plane
                 If (Not firstFeature Is Nothing) Then
                     firstFeature = firstFeature.GetNextFeature
                     If (Not firstFeature Is Nothing) Then
                         If firstFeature.GetTypeName = "RefPlane" Then
-                            userIgnoredWarningValue = True
-                            Teilname = firstFeature.name
+                            planeFound = True
+                            planename1 = firstFeature.name
                             refPlanes(0) = firstFeature.GetSpecificFeature2
                         End If
                     End If
                 End If
-                swError = swError + 1
+                searchCount = searchCount + 1
             Loop
 
-            swError = 1
-            userIgnoredWarningValue = False
+            searchCount = 1
+            planeFound = False
 
-            Do While (Not userIgnoredWarningValue) And (swError < 30)
+            Do While (Not planeFound) And (searchCount < 30)
                 '' First feature returns standard ref plane
                 If (Not firstFeature Is Nothing) Then
                     firstFeature = firstFeature.GetNextFeature
                     If (Not firstFeature Is Nothing) Then
                         If firstFeature.GetTypeName = "RefPlane" Then
-                            userIgnoredWarningValue = True
-                            Outer_Cone_name = firstFeature.name
+                            planeFound = True
+                            planename2 = firstFeature.name
                             refPlanes(1) = firstFeature.GetSpecificFeature2
                         End If
                     End If
                 End If
-                swError = swError + 1
+                searchCount = searchCount + 1
             Loop
 
-            swError = 1
-            userIgnoredWarningValue = False
+            searchCount = 1
+            planeFound = False
 
-            Do While (Not userIgnoredWarningValue) And (swError < 30)
+            Do While (Not planeFound) And (searchCount < 30)
                 '' First feature returns standard ref plane
                 If (Not firstFeature Is Nothing) Then
                     firstFeature = firstFeature.GetNextFeature
                     If (Not firstFeature Is Nothing) Then
                         If firstFeature.GetTypeName = "RefPlane" Then
-                            userIgnoredWarningValue = True
-                            aufnahmebohrungName = firstFeature.name
+                            planeFound = True
+                            planename3 = firstFeature.name
                             refPlanes(2) = firstFeature.GetSpecificFeature2
                         End If
                     End If
                 End If
-                swError = swError + 1
+                searchCount = searchCount + 1
             Loop
 
             SelectionMgr = Part.SelectionManager
@@ -212,7 +212,7 @@ Partial Module SW
             Sketch.AddToDB = True
 
             '' bezugskegel sketch select on default reference plane
-            swModelDocExt.SelectByID2(Teilname, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
+            swModelDocExt.SelectByID2(planename1, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
             Sketch.InsertSketch(True)
 
             ' Half-section of the blank: x is the radius and y the axial position. Each later line
@@ -423,22 +423,22 @@ Partial Module SW
             swFeatMgr.InsertCutBlend(False, False, False, 1, 0, 0, False, 0, 0, 0, True, True)
 
             SelectionMgr = Part.SelectionManager
-            ' The cut blend just created is read from the selection and kept as kegelAchse. It is
+            ' The cut blend just created is read from the selection and kept as cutBlend. It is
             ' then used for the pattern and for SavedatatoCAD.
-            kegelAchse = SelectionMgr.GetSelectedObject6(1, -1)
+            cutBlend = SelectionMgr.GetSelectedObject6(1, -1)
             Call Settgltempaxis(Part)
-            Fertigungsachse = Getaxis(Part, Teilname, aufnahmebohrungName)
+            Fertigungsachse = Getaxis(Part, planename1, planename3)
 
             ' The feature to pattern gets mark 4 and the axis mark 1; FeatureCircularPattern2
             ' reads both marks.
-            Part.Extension.SelectByID2(kegelAchse.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
+            Part.Extension.SelectByID2(cutBlend.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
 
             Part.Extension.SelectByID2(Fertigungsachse.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
 
             Part.ActivateSelectedFeature()
 
             '' circular pattern
-            swFeatMgr.FeatureCircularPattern2(aufnahmebohrungCount,
+            swFeatMgr.FeatureCircularPattern2(patternCount,
                                               2 * Pi / numToothCuts, False, "PatDir", False)
 
             Part.ClearSelection2(True)
@@ -456,7 +456,7 @@ Partial Module SW
             ' A bore is cut only for a diameter above 0. A 20 mm bore becomes a 0.01 m radius cut
             ' through all from the second reference plane.
             If bevelgear.bohrungsdurchmesser > 0 Then
-                swModelDocExt.SelectByID2(Outer_Cone_name, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
+                swModelDocExt.SelectByID2(planename2, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
 
                 Part.SketchManager.InsertSketch(True)
                 Part.SketchManager.CreateCircleByRadius(0, 0, 0, bevelgear.bohrungsdurchmesser / 2000)
@@ -479,17 +479,17 @@ Partial Module SW
             '' deactivate sketch creation
             Part.SketchManager.AddToDB = False
 
-            Call SavedatatoCAD(Part, kegelAchse, bevelgear.XML_Data)
+            Call SavedatatoCAD(Part, cutBlend, bevelgear.XML_Data)
 
             '' Surface erzeugen
             If showSurface Then
-                Dim colorSurface = Part.GetConfigurationNames
+                Dim configNames = Part.GetConfigurationNames
 
                 '' select default reference plane
-                swModelDocExt.SelectByID2(Teilname, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
+                swModelDocExt.SelectByID2(planename1, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
                 Part.SketchManager.InsertSketch(True)
                 ' firstFeature is reused here to hold the axis for the surface revolves.
-                firstFeature = Getaxis(Part, Teilname, aufnahmebohrungName)
+                firstFeature = Getaxis(Part, planename1, planename3)
 
                 'zahnkopfkreis
                 Dim y As Double = bevelgear.LA + bevelgear.LW
@@ -503,7 +503,7 @@ Partial Module SW
                 swFeatMgr.FeatureRevolve2(True, False, False, False, False, False, 0, 0, 6.2831853071796, 0, False, False, 0,
                                            0, 0, 0, 0, True, True, True)
                 swFeature = Part.SelectionManager.GetSelectedObject6(1, -1)
-                Dim customPropValues = swFeature.GetMaterialPropertyValues2(swInConfigurationOpts_e.swSpecifyConfiguration, colorSurface)
+                Dim customPropValues = swFeature.GetMaterialPropertyValues2(swInConfigurationOpts_e.swSpecifyConfiguration, configNames)
                 customPropValues(0) = 0
                 customPropValues(1) = 0.55686
                 customPropValues(2) = 0.51373
@@ -513,12 +513,12 @@ Partial Module SW
                 customPropValues(6) = 0.5
                 customPropValues(7) = 0.5
                 customPropValues(8) = 0.5
-                swFeature.SetMaterialPropertyValues2(customPropValues, swInConfigurationOpts_e.swSpecifyConfiguration, colorSurface)
+                swFeature.SetMaterialPropertyValues2(customPropValues, swInConfigurationOpts_e.swSpecifyConfiguration, configNames)
 
                 Part.ClearSelection2(True)
 
                 '' select default reference plane
-                swModelDocExt.SelectByID2(Teilname, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
+                swModelDocExt.SelectByID2(planename1, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
                 Part.SketchManager.InsertSketch(True)
 
                 'teilkegel
@@ -544,7 +544,7 @@ Partial Module SW
                                            0, 0, 0, 0, True, True, True)
 
                 swFeature = Part.SelectionManager.GetSelectedObject6(1, -1)
-                customPropValues = swFeature.GetMaterialPropertyValues2(swInConfigurationOpts_e.swSpecifyConfiguration, colorSurface)
+                customPropValues = swFeature.GetMaterialPropertyValues2(swInConfigurationOpts_e.swSpecifyConfiguration, configNames)
                 customPropValues(0) = 0
                 customPropValues(1) = 0.55686
                 customPropValues(2) = 0.51373
@@ -554,12 +554,12 @@ Partial Module SW
                 customPropValues(6) = 0.5
                 customPropValues(7) = 0.5
                 customPropValues(8) = 0.5
-                swFeature.SetMaterialPropertyValues2(customPropValues, swInConfigurationOpts_e.swSpecifyConfiguration, colorSurface)
+                swFeature.SetMaterialPropertyValues2(customPropValues, swInConfigurationOpts_e.swSpecifyConfiguration, configNames)
 
                 Part.ClearSelection2(True)
 
                 '' select default reference plane
-                swModelDocExt.SelectByID2(Teilname, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
+                swModelDocExt.SelectByID2(planename1, "PLANE", 0, 0, 0, False, 0, SwCallout, 0)
                 Part.SketchManager.InsertSketch(True)
 
                 'zahnfußkreis
@@ -579,7 +579,7 @@ Partial Module SW
                                            0, 0, 0, 0, True, True, True)
 
                 swFeature = Part.SelectionManager.GetSelectedObject6(1, -1)
-                customPropValues = swFeature.GetMaterialPropertyValues2(swInConfigurationOpts_e.swSpecifyConfiguration, colorSurface)
+                customPropValues = swFeature.GetMaterialPropertyValues2(swInConfigurationOpts_e.swSpecifyConfiguration, configNames)
                 customPropValues(0) = 0
                 customPropValues(1) = 0.55686
                 customPropValues(2) = 0.51373
@@ -589,7 +589,7 @@ Partial Module SW
                 customPropValues(6) = 0.5
                 customPropValues(7) = 0.5
                 customPropValues(8) = 0.5
-                swFeature.SetMaterialPropertyValues2(customPropValues, swInConfigurationOpts_e.swSpecifyConfiguration, colorSurface)
+                swFeature.SetMaterialPropertyValues2(customPropValues, swInConfigurationOpts_e.swSpecifyConfiguration, configNames)
 
 
                 Part.ClearSelection2(True)
