@@ -33,7 +33,7 @@ Partial Module SW
         Dim pfad() As Double
         Dim a As Integer
         Dim aint As Integer
-        Dim feature As Integer
+        Dim patternCount As Integer
         Dim Templatepath As String = ""
 
         If SWApp IsNot Nothing Then
@@ -69,9 +69,9 @@ Partial Module SW
         Try
             ' The pattern count includes the seed cut: |z| instances, or toothCount + 1 clamped to
             ' 2 .. |z| when the setting asks for a part of the teeth only.
-            feature = Math.Abs(gear.z)
+            patternCount = Math.Abs(gear.z)
             If useToothCount = True Then
-                feature = Math.Min(Math.Max(toothCount + 1, 2), feature)
+                patternCount = Math.Min(Math.Max(toothCount + 1, 2), patternCount)
             End If
 
             skman = Part.SketchManager
@@ -148,7 +148,7 @@ Partial Module SW
             Part.ClearSelection2(True)
             Modext.SelectByID2(Cutprofile.name, "BODYFEATURE", 0, 0, 0, False, 4, Nothing, 0)
             Modext.SelectByID2(Gearaxis.name, "AXIS", 0, 0, 0, True, 1, Nothing, 0)
-            Part.FeatureManager.FeatureCircularPattern2(feature, 2 * Pi() / Math.Abs(gear.z), False, "PatDir", False)
+            Part.FeatureManager.FeatureCircularPattern2(patternCount, 2 * Pi() / Math.Abs(gear.z), False, "PatDir", False)
             Part.ClearSelection2(True)
             ' The axis was only needed for the pattern.
             Modext.SelectByID2(Gearaxis.name, "AXIS", 0, 0, 0, False, 0, Nothing, 0)

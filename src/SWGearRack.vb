@@ -35,7 +35,7 @@ Partial Module SW
         Dim distj As Double
         Dim distb As Double
         Dim distoffset As Double
-        Dim feature As Integer
+        Dim patternCount As Integer
         Dim Templatepath As String
 
         If SWApp IsNot Nothing Then
@@ -95,15 +95,15 @@ Partial Module SW
                 ' The pattern count includes the seed cut, so toothCount + 1 instances are made,
                 ' clamped to 2 .. |z| + 1. Example: z = 40 and toothCount = 50 gives 41, and
                 ' toothCount = 0 gives 2.
-                feature = toothCount + 1
+                patternCount = toothCount + 1
 
-                If feature < 2 Then
-                    feature = 2
-                ElseIf feature > Math.Abs(gear.z) + 1 Then
-                    feature = Math.Abs(gear.z) + 1
+                If patternCount < 2 Then
+                    patternCount = 2
+                ElseIf patternCount > Math.Abs(gear.z) + 1 Then
+                    patternCount = Math.Abs(gear.z) + 1
                 End If
             Else
-                feature = Math.Abs(gear.z) + 1
+                patternCount = Math.Abs(gear.z) + 1
             End If
 
             dista = 0
@@ -339,7 +339,7 @@ Partial Module SW
             Modext.SelectByID2(Gearaxis.name, "AXIS", 0, 0, 0, True, 1, Nothing, Nothing)
             ' Spacing is the pitch in metres. Example: stirnteilung = 6.283 mm gives 0.006283 m
             ' between instances.
-            Part.FeatureManager.FeatureLinearPattern2(feature, gear.stirnteilung / 1000, 0, 0, False, False, "NULL", "NULL", False)
+            Part.FeatureManager.FeatureLinearPattern2(patternCount, gear.stirnteilung / 1000, 0, 0, False, False, "NULL", "NULL", False)
 
             Part.SketchManager.AddToDB = False
             Part.ClearSelection2(True)
