@@ -23,7 +23,7 @@ Partial Module SW
         Dim swFeature As Feature = Nothing
         Dim sCalloutObject As Callout = Nothing
         Dim swFeat As Feature = Nothing
-        Dim SwSKMgr As Sketch = Nothing
+        Dim profileSketch As Sketch = Nothing
         Dim skPathSegments(3) As SketchLine
         Dim swSelData As SelectData = Nothing
         Dim SkLine As SketchLine = Nothing
@@ -162,7 +162,7 @@ Partial Module SW
             ' mm.
             laengenWinkelP1P2 = Tan(hirth.fraesbahnwinkel_alpha_gegen / 180 * Math.PI) * ((hirth.outerDiameter - hirth.innenDiameter) / 2) + ergvergleich
 
-            SwSKMgr = swSketchMgr.ActiveSketch
+            profileSketch = swSketchMgr.ActiveSketch
             ' The four lines form a closed profile below the origin. Dividing by 2000 turns a
             ' diameter in mm into a radius in m, so 100 mm gives 0.05 m. The top edge slopes from
             ' depth laengenWinkelP1P2 at the bore to depth ergvergleich at the rim.
@@ -321,9 +321,9 @@ Partial Module SW
             swFeat = Nothing
         End If
 
-        If Not SwSKMgr Is Nothing Then
-            ReleaseComObject(SwSKMgr)
-            SwSKMgr = Nothing
+        If Not profileSketch Is Nothing Then
+            ReleaseComObject(profileSketch)
+            profileSketch = Nothing
 
         End If
 
