@@ -41,7 +41,7 @@ Partial Module SW
         Dim nr_axesType As Integer
         Dim val2 As Integer
 
-        Dim annotated As Boolean
+        Dim automaticSolve As Boolean
 
         ' Layout: 0 = length in mm, 1 = running ID, 2 = diameter at the left end in mm, 3 =
         ' diameter at the right end in mm.
@@ -57,9 +57,9 @@ Partial Module SW
 
         Dim angle_z As Double
 
-        ' dia_min holds an X position in metres, not a diameter. It starts at the left end of the
+        ' boreEndX holds an X position in metres. It starts at the left end of the
         ' first shaft segment and is later advanced along the bore.
-        Dim dia_min As Double
+        Dim boreEndX As Double
 
         'make sure that sw is launched
         If SWApp IsNot Nothing Then
@@ -219,7 +219,7 @@ Partial Module SW
                     ' Automatic solve is switched off while the segments are read. The previous
                     ' setting is restored afterwards, and InsertSketch(True) leaves sketch edit
                     ' mode.
-                    annotated = swSketch.GetAutomaticSolve
+                    automaticSolve = swSketch.GetAutomaticSolve
                     swSketch.SetAutomaticSolve(False)
 
                     vSketchSegments = swSketch.GetSketchSegments
@@ -268,7 +268,7 @@ Partial Module SW
                         End If
                     Next
 
-                    swSketch.SetAutomaticSolve(annotated)
+                    swSketch.SetAutomaticSolve(automaticSolve)
                     swModel.SketchManager.InsertSketch(True)
 
                     ' IDs (j) are handed out in the order this sort leaves the list.
@@ -287,7 +287,7 @@ Partial Module SW
                             'Segment bzw. Punkt1 kleiner Punkt2
 
                             If i = 0 Then
-                                dia_min = x1
+                                boreEndX = x1
                             End If
 
                             segment(0) = Abs(Round((x2 - x1) * 1000, 4))
@@ -301,7 +301,7 @@ Partial Module SW
                             'Segment umdrehen bzw. Punkt2 kleiner Punkt1 (Link ganz vorne)
 
                             If i = 0 Then
-                                dia_min = x2
+                                boreEndX = x2
                             End If
 
                             segment(0) = Abs(Round((x1 - x2) * 1000, 4))
@@ -344,7 +344,7 @@ Partial Module SW
                             swSubFeat = swSubFeat.GetNextSubFeature
                         End While
 
-                        annotated = swSketch.GetAutomaticSolve
+                        automaticSolve = swSketch.GetAutomaticSolve
                         swSketch.SetAutomaticSolve(False)
                         vSketchSegments = swSketch.GetSketchSegments
 
@@ -395,7 +395,7 @@ Partial Module SW
                             End If
                         Next
 
-                        swSketch.SetAutomaticSolve(annotated)
+                        swSketch.SetAutomaticSolve(automaticSolve)
                         swModel.SketchManager.InsertSketch(True)
 
                         myPoints3Dlist.Sort(New Point3DLine_XKoord_Comparer)
@@ -408,9 +408,9 @@ Partial Module SW
                             ' bore line becomes a hollow segment with both diameters 0. Example:
                             ' shaft starts at x = 0 and the bore line at x = 0.02, giving a length
                             ' of 20.
-                            If Min(x1, x2) > dia_min Then
+                            If Min(x1, x2) > boreEndX Then
 
-                                segment(0) = Round((Min(x1, x2) - dia_min) * 1000, 4)
+                                segment(0) = Round((Min(x1, x2) - boreEndX) * 1000, 4)
                                 segment(1) = j
                                 segment(2) = 0
                                 segment(3) = 0
@@ -428,15 +428,15 @@ Partial Module SW
                                 segment(1) = j
                                 segment(2) = Abs(Round((myPoints3Dlist.Item(i)(0).y - axisY1) * 2000, 4))
                                 segment(3) = Abs(Round((myPoints3Dlist.Item(i)(1).y - axisY1) * 2000, 4))
-                                ' Advance dia_min to the right end of this bore line, so the next
+                                ' Advance boreEndX to the right end of this bore line, so the next
                                 ' gap is measured from here.
-                                dia_min = x2
+                                boreEndX = x2
                             Else
                                 segment(0) = Round((x1 - x2) * 1000, 4)
                                 segment(1) = j
                                 segment(2) = Abs(Round((myPoints3Dlist.Item(i)(1).y - axisY1) * 2000, 4))
                                 segment(3) = Abs(Round((myPoints3Dlist.Item(i)(0).y - axisY1) * 2000, 4))
-                                dia_min = x1
+                                boreEndX = x1
                             End If
 
                             ShaftSegment = New ClShaftSegment
