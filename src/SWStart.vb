@@ -12,7 +12,7 @@ Partial Module SW
     ''' </summary>
     Public Function LoaddataCAD(ByRef calctype As String, Optional ByRef hstype As Short = 0, Optional ByRef FromDrawing As Boolean = False, Optional ByRef herstelldaten As Boolean = False,
                                 Optional ByRef bevelgearSubtype As String = "") As String
-        Dim Part As Object = Nothing
+        Dim swParam As Object = Nothing
         Dim swSelMgr As SldWorks.SelectionMgr = Nothing
         Dim swModel As SldWorks.ModelDoc2
         Dim dropref As Object = Nothing
@@ -174,8 +174,8 @@ Partial Module SW
                                     ' always refer to the same feature.
                                     ReDim Preserve att_param(0 To count)
                                     ReDim Preserve feat(0 To count)
-                                    Part = Att.GetParameter("GALBEDOR_eACalculation_Data")
-                                    att_param(count) = Part.GetStringValue
+                                    swParam = Att.GetParameter("GALBEDOR_eACalculation_Data")
+                                    att_param(count) = swParam.GetStringValue
                                     feat(count) = Att.GetEntity
                                     count = count + 1
                                 End If
@@ -408,9 +408,9 @@ Partial Module SW
 
         ' Releases the COM references held here instead of waiting for garbage collection. Early
         ' exits by GoTo do not pass through this block.
-        If Part Is Nothing = False Then
-            ReleaseComObject(Part)
-            Part = Nothing
+        If swParam Is Nothing = False Then
+            ReleaseComObject(swParam)
+            swParam = Nothing
         End If
         If swSelMgr Is Nothing = False Then
             ReleaseComObject(swSelMgr)
