@@ -51,7 +51,7 @@ Partial Module SW
         Dim swCallout As SolidWorks.Interop.sldworks.Callout = Nothing
         Dim selobjtyp As Integer
         Dim errs As Integer
-        Dim swmodel As SolidWorks.Interop.sldworks.ModelDocExtension
+        Dim swModelExt As SolidWorks.Interop.sldworks.ModelDocExtension
         Dim sellength As Integer
 
 
@@ -59,7 +59,7 @@ Partial Module SW
         ' SetText or InsertNote.
         If notetext = "" Then notetext = "  "
 
-        swmodel = drawing.Extension
+        swModelExt = drawing.Extension
 
 
         ' Below version 16 the older SetAddToDB call is used. AddToDB must be switched off again
@@ -75,14 +75,14 @@ Partial Module SW
         drawing.ClearSelection2(True)
 
         'testen ob der Name schon vergeben ist
-        Dim sWIDString As String = drawing.GetCurrentSheet().GetName()
+        Dim sheetName As String = drawing.GetCurrentSheet().GetName()
 
         ' The note is looked up on the current sheet as "name@sheet". A match is updated in place,
         ' so repeated calls do not pile up duplicate notes.
         If Val(sldwversion) < 13 Then
-            boolstatus = swmodel.SelectByID(notename & "@" & sWIDString, "NOTE", 0, 0, 0, False, errs, swCallout)
+            boolstatus = swModelExt.SelectByID(notename & "@" & sheetName, "NOTE", 0, 0, 0, False, errs, swCallout)
         Else
-            boolstatus = swmodel.SelectByID2(notename & "@" & sWIDString, "NOTE", 0, 0, 0, False, errs, swCallout, 0)
+            boolstatus = swModelExt.SelectByID2(notename & "@" & sheetName, "NOTE", 0, 0, 0, False, errs, swCallout, 0)
         End If
 
         If boolstatus Then
@@ -230,9 +230,9 @@ NoteDone:
             swAnnot = Nothing
         End If
 
-        If IsNothing(swmodel) = False Then
-            ReleaseComObject(swmodel)
-            swmodel = Nothing
+        If IsNothing(swModelExt) = False Then
+            ReleaseComObject(swModelExt)
+            swModelExt = Nothing
         End If
 
         If IsNothing(swCallout) = False Then
@@ -297,7 +297,7 @@ NoteDone:
     ''' </summary>
     Public Sub SavedatatoCAD(ByRef SWPart As SolidWorks.Interop.sldworks.ModelDoc2, ByRef swFeat As Object, ByRef objXML As XmlDocument)
         Dim Attributname As String, swAttDefC As SolidWorks.Interop.sldworks.AttributeDef, swAttC As Object
-        Dim vPropArr As Object, swParameterC As SolidWorks.Interop.sldworks.Parameter
+        Dim swSelAttr As Object, swParameterC As SolidWorks.Interop.sldworks.Parameter
         Dim swSelMgrC As SolidWorks.Interop.sldworks.SelectionMgr, boolstatus As Boolean
         Dim errs As Integer
         Dim attNumberUnique As Short
@@ -345,24 +345,24 @@ NoteDone:
 
         'rausfinden auf welches feature das attribut gezeichnet wurde
         If Val(sldwversion) < 14 Then
-            vPropArr = swSelMgrC.GetSelectedObject3(1)
+            swSelAttr = swSelMgrC.GetSelectedObject3(1)
         Else
-            vPropArr = swSelMgrC.GetSelectedObject6(1, -1)
+            swSelAttr = swSelMgrC.GetSelectedObject6(1, -1)
         End If
 
         ' Nothing is selected when the attribute could not be made or selected.
-        If IsNothing(vPropArr) = False Then swAttC = vPropArr.GetSpecificFeature
+        If IsNothing(swSelAttr) = False Then swAttC = swSelAttr.GetSpecificFeature
 
         If boolstatus Then
             swSelMgrC = SWPart.SelectionManager
 
             'rausfinden auf welches feature das attribut gezeichnet wurde
             If Val(sldwversion) < 14 Then
-                vPropArr = swSelMgrC.GetSelectedObject3(1)
+                swSelAttr = swSelMgrC.GetSelectedObject3(1)
             Else
-                vPropArr = swSelMgrC.GetSelectedObject6(1, -1)
+                swSelAttr = swSelMgrC.GetSelectedObject6(1, -1)
             End If
-            swAttC = vPropArr.GetSpecificFeature
+            swAttC = swSelAttr.GetSpecificFeature
             ' This parameter name must match the one added to the definition above.
             swParameterC = swAttC.GetParameter("GALBEDOR_eACalculation_Data")
             ' The whole XML document is stored as a single string value.
@@ -375,9 +375,9 @@ NoteDone:
             swAttDefC = Nothing
         End If
 
-        If IsNothing(vPropArr) = False Then
-            ReleaseComObject(vPropArr)
-            vPropArr = Nothing
+        If IsNothing(swSelAttr) = False Then
+            ReleaseComObject(swSelAttr)
+            swSelAttr = Nothing
         End If
 
         If IsNothing(swAttC) = False Then
