@@ -18,14 +18,14 @@ Partial Module SW
         Dim swEntity As Entity
         Dim status As Boolean
         Dim swAttribute As Object
-        Dim paramSrc As Object
+        Dim swSelAttr As Object
         Dim paramDest As Parameter = Nothing
         Dim swSelMgr As SelectionMgr
         Dim swAttributeName As String
         Dim numAttrib As Integer
         Dim attName As String
         Dim i As Short = 0
-        Dim swMisc As Object
+        Dim swAttrFeature As Object
 
         swSelMgr = part.SelectionManager
 
@@ -92,12 +92,12 @@ Partial Module SW
 
         ' Versions below 14 use the older selection call.
         If Val(CStr(sldwversion)) < 14 Then
-            paramSrc = swSelMgr.GetSelectedObject3(1)
+            swSelAttr = swSelMgr.GetSelectedObject3(1)
         Else
-            paramSrc = swSelMgr.GetSelectedObject6(1, -1)
+            swSelAttr = swSelMgr.GetSelectedObject6(1, -1)
         End If
         ' Nothing is selected when the attribute could not be made or selected.
-        If Not paramSrc Is Nothing Then swMisc = paramSrc.GetSpecificFeature()
+        If Not swSelAttr Is Nothing Then swAttrFeature = swSelAttr.GetSpecificFeature()
 
 
 
@@ -105,12 +105,12 @@ Partial Module SW
         If status Then
             swSelMgr = part.SelectionManager
             If Val(CStr(sldwversion)) < 14 Then
-                paramSrc = swSelMgr.GetSelectedObject3(1)
+                swSelAttr = swSelMgr.GetSelectedObject3(1)
             Else
-                paramSrc = swSelMgr.GetSelectedObject6(1, -1)
+                swSelAttr = swSelMgr.GetSelectedObject6(1, -1)
             End If
-            swMisc = paramSrc.GetSpecificFeature()
-            paramDest = swMisc.GetParameter("GALBEDOR_eA_ID")
+            swAttrFeature = swSelAttr.GetSpecificFeature()
+            paramDest = swAttrFeature.GetParameter("GALBEDOR_eA_ID")
 
             paramDest.SetStringValue(id)
 
@@ -124,13 +124,13 @@ Partial Module SW
             ReleaseComObject(myAttributeDef)
             myAttributeDef = Nothing
         End If
-        If (Not paramSrc Is Nothing) Then
-            ReleaseComObject(paramSrc)
-            paramSrc = Nothing
+        If (Not swSelAttr Is Nothing) Then
+            ReleaseComObject(swSelAttr)
+            swSelAttr = Nothing
         End If
-        If (Not swMisc Is Nothing) Then
-            ReleaseComObject(swMisc)
-            swMisc = Nothing
+        If (Not swAttrFeature Is Nothing) Then
+            ReleaseComObject(swAttrFeature)
+            swAttrFeature = Nothing
         End If
         If (Not paramDest Is Nothing) Then
             ReleaseComObject(paramDest)
