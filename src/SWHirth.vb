@@ -118,8 +118,6 @@ Partial Module SW
                     If Not (swFeat Is Nothing) Then
                         If swFeat.GetTypeName = "RefPlane" Then
                             FoundFlag = True
-                            Dim selectName As String
-                            selectName = swFeat.Name
                         End If
                     End If
                 End If

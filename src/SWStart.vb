@@ -18,7 +18,6 @@ Partial Module SW
         Dim dropref As Object = Nothing
         Dim openpart As Object = Nothing
         Dim feat(0) As Object
-        Dim openfeat As SldWorks.Feature
         Dim swComp As SldWorks.Feature = Nothing
         Dim Att As SldWorks.Attribute = Nothing
         Dim attrdef As SldWorks.AttributeDef = Nothing
