@@ -27,7 +27,7 @@ Partial Module SW
         Dim attributes As XmlAttribute = Nothing
         Dim tableFontNode As XmlNode
         Dim tableTypeNodes As XmlNodeList
-        Dim tableTypeNode, tableNode, rowNode, cellNode, columnNode1, insertRowNode As XmlNode
+        Dim tableTypeNode, tableNode, rowNode, cellNode, columnNode, insertRowNode As XmlNode
         Dim fontNode As XmlNode = Nothing
         Dim styleformat, cellType As String
         Dim columnList As List(Of XmlNode) = Nothing
@@ -49,7 +49,7 @@ Partial Module SW
         Dim rowID As Integer
         Dim contentHidden As New List(Of String)
         Dim headlinetextstyle As String = ""
-        Dim format1 As String = ""
+        Dim cellFormat As String = ""
         Dim fontSize As Double
         Dim fontBold, fontItalic, fontUnderline, fontVertical As Boolean
         Dim fontName As String = ""
@@ -249,8 +249,8 @@ Partial Module SW
                                     celldata = tableTypeNode.ChildNodes
                                     'Spaltenformate ermitteln
                                     columnList = New List(Of XmlNode)
-                                    For Each columnNode1 In celldata
-                                        If columnNode1.Name = "COLUMN" Then columnList.Add(columnNode1)
+                                    For Each columnNode In celldata
+                                        If columnNode.Name = "COLUMN" Then columnList.Add(columnNode)
                                     Next
                                 Case "ROWTYPE"
                                     celldata = tableTypeNode.ChildNodes
@@ -294,32 +294,32 @@ Partial Module SW
                     End If
                 End If
 
-                ' columncount1 counts every COLUMN, visible or hidden, because hidden columns
+                ' columnCount counts every COLUMN, visible or hidden, because hidden columns
                 ' still become table columns and are only hidden at the end. tablewidth sums only
                 ' the visible widths and is used to place an image on the right. A header row is
                 ' added when any visible column has a non-empty header.
-                Dim columncount1 = 0
+                Dim columnCount = 0
                 If columnList IsNot Nothing Then
                     insertCount = 0
                     hasHeaderRow = False
-                    For Each columnNode1 In columnList
-                        If columnNode1.Name = "COLUMN" Then
-                            If columnNode1.Attributes.GetNamedItem("visible").Value Then
-                                If (columnNode1.Attributes.GetNamedItem("header").Value <> "") And Not (hasHeaderRow) Then hasHeaderRow = True
-                                tablewidth = tablewidth + (Val(columnNode1.Attributes.GetNamedItem("width").Value)) / 1000
+                    For Each columnNode In columnList
+                        If columnNode.Name = "COLUMN" Then
+                            If columnNode.Attributes.GetNamedItem("visible").Value Then
+                                If (columnNode.Attributes.GetNamedItem("header").Value <> "") And Not (hasHeaderRow) Then hasHeaderRow = True
+                                tablewidth = tablewidth + (Val(columnNode.Attributes.GetNamedItem("width").Value)) / 1000
                             Else
-                                contentHidden.Add(columnNode1.Attributes.GetNamedItem("id").Value)
+                                contentHidden.Add(columnNode.Attributes.GetNamedItem("id").Value)
                             End If
-                            columnNameList.Add(columnNode1)
+                            columnNameList.Add(columnNode)
                         End If
-                        columncount1 = columncount1 + 1
+                        columnCount = columnCount + 1
                     Next
                 End If
 
                 ' Version 1 templates use at most four columns, so any further COLUMN entries get
                 ' no table column.
-                If (columncount1 > 4) And (version <= 1) Then
-                    columncount1 = 4
+                If (columnCount > 4) And (version <= 1) Then
+                    columnCount = 4
                 End If
 
                 ' add row information
@@ -399,9 +399,9 @@ Partial Module SW
                     ' Each visible INSERT gets one row, plus one row when a header row is needed.
                     ' When the title is shown it uses row 0, so every later row is written at
                     ' offset cell.
-                    tbkTable = drawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount + 1, columncount1)
+                    tbkTable = drawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount + 1, columnCount)
                 Else
-                    tbkTable = drawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount, columncount1)
+                    tbkTable = drawing.InsertTableAnnotation2(False, x + imageShift, y - tableShift, swBOMConfigurationAnchorType_e.swBOMConfigurationAnchor_TopLeft, "", insertCount, columnCount)
                 End If
 
                 tbkTable.BorderLineWeight = borderwidth
@@ -409,7 +409,7 @@ Partial Module SW
 
                 ' Every column gets its width, including columns that are hidden later. The widths
                 ' are converted from millimetres to metres.
-                For columnNumber = 0 To columncount1 - 1
+                For columnNumber = 0 To columnCount - 1
                     tbkTable.SetColumnWidth(columnNumber, (Val(columnNameList(columnNumber).Attributes.GetNamedItem("width").Value)) / 1000, swTableRowColChange_e.swTableRowColChange_TableSizeCanChange)
                 Next
 
@@ -451,8 +451,8 @@ Partial Module SW
                     'txt-Feld bestimmen
                     attributes = styleXcolumnNode.Attributes.GetNamedItem("headerRow")
                     If attributes Is Nothing Then
-                        columnNode1 = columnList(0)
-                        attributes = columnNode1.Attributes.GetNamedItem("row")
+                        columnNode = columnList(0)
+                        attributes = columnNode.Attributes.GetNamedItem("row")
                     End If
                     rowNumber = Convert.ToInt32(attributes.Value)
                     ' This lookup relies on Exit For leaving the matching ROW in rowNode. The same
@@ -481,9 +481,9 @@ Partial Module SW
                             rowID = i + 1
                         End If
                     Next
-                    For iCol = 0 To columncount1 - 1
-                        columnNode1 = columnNameList(iCol)
-                        value = columnNode1.Attributes.GetNamedItem("header").Value
+                    For iCol = 0 To columnCount - 1
+                        columnNode = columnNameList(iCol)
+                        value = columnNode.Attributes.GetNamedItem("header").Value
                         If (value <> "") Then
                             If usingUserStyle Then
                                 cellFontID = cellFontIDList(iCol)
@@ -576,7 +576,7 @@ Partial Module SW
 
                     styleformat = cellNode.Attributes.GetNamedItem("format").Value
 
-                    For iCol = 0 To columncount1 - 1
+                    For iCol = 0 To columnCount - 1
                         rowID = 0
                         cellFontIDList.Clear()
                         For j = 0 To colFontIDList.Length - 1
@@ -651,9 +651,9 @@ Partial Module SW
                                 cellType = cellNode.Attributes.GetNamedItem("type").Value
                                 styleXCellFormatNode = cellNode.Attributes.GetNamedItem("format")
                                 If styleXCellFormatNode IsNot Nothing Then
-                                    format1 = styleXCellFormatNode.Value
+                                    cellFormat = styleXCellFormatNode.Value
                                 Else
-                                    format1 = ""
+                                    cellFormat = ""
                                 End If
 
                                 If cellType = "lang" Then
@@ -666,11 +666,11 @@ Partial Module SW
                                     ' The format is applied only when the XPath lookup did not
                                     ' return the "xPathError" marker and the value is numeric. Val
                                     ' parses only "." as a decimal separator, while
-                                    ' ToString(format1) formats with the current culture. For
+                                    ' ToString(cellFormat) formats with the current culture. For
                                     ' example, format "0.00" on 12.3456 gives "12.35" or "12,35".
-                                    If (Not cellValue.Equals("xPathError")) And (Not format1.Equals("")) Then
-                                        If IsNumeric(cellValue) And (Not format1.Equals("")) Then
-                                            cellValue = (Val(Testdezimal(cellValue))).ToString(format1)
+                                    If (Not cellValue.Equals("xPathError")) And (Not cellFormat.Equals("")) Then
+                                        If IsNumeric(cellValue) And (Not cellFormat.Equals("")) Then
+                                            cellValue = (Val(Testdezimal(cellValue))).ToString(cellFormat)
                                         End If
 
                                     End If
@@ -731,7 +731,7 @@ Partial Module SW
                 ' Exit For hides only the first column with a given id.
                 If (contentHidden.Count > 0) Then
                     For i = 0 To contentHidden.Count - 1
-                        For iCol = 0 To columncount1 - 1
+                        For iCol = 0 To columnCount - 1
                             If (contentHidden(i) = columnNameList(iCol).Attributes.GetNamedItem("id").Value) Then
                                 tbkTable.ColumnHidden(iCol) = True
                                 Exit For
