@@ -1197,25 +1197,25 @@ errorhandler:
     Public Function GetStandardTemplateFile(ByRef type As Integer) As String
         Dim typeCollection As XmlNodeList
         Select Case type
-            Case 2
+            Case BEVELGEARS
                 If bevelgear.modulName = "SpiralBevelGearApplet" Then
                     typeCollection = objINIXML.GetElementsByTagName("spiralbevelgear")
                 Else
                     typeCollection = objINIXML.GetElementsByTagName("bevelgear")
                 End If
-            Case 4, 5
+            Case GEARRACK, GEARRACKPINION
                 typeCollection = objINIXML.GetElementsByTagName("gearrack")
-            Case 0
+            Case GEARS
                 typeCollection = objINIXML.GetElementsByTagName("gear")
-            Case 6
+            Case GEARTRAIN
                 typeCollection = objINIXML.GetElementsByTagName("geartrain")
-            Case 7
+            Case HIRTHCONNECTION
                 typeCollection = objINIXML.GetElementsByTagName("hirth")
-            Case 8
+            Case PLANETARYGEARTRAIN
                 typeCollection = objINIXML.GetElementsByTagName("planetarygeartrain")
-            Case 3
+            Case SINGLEGEAR
                 typeCollection = objINIXML.GetElementsByTagName("singlegear")
-            Case 1
+            Case ZAHNWELLEN
                 typeCollection = objINIXML.GetElementsByTagName("involutesplines")
             Case Else
                 typeCollection = Nothing
@@ -1231,7 +1231,7 @@ errorhandler:
                     If Not fileCollection Is Nothing Then
                         For j = 0 To fileCollection.Count - 1
                             Select Case type
-                                Case 2
+                                Case BEVELGEARS
                                     If bevelgear.isRitzel = True And GetAttrValuedbl(fileCollection(j), "bevelgearID") = 0 Then
                                         If GetAttrValueBool(fileCollection(j), "standard") Then
                                             GetStandardTemplateFile = GetAttrValue(fileCollection(j), "filename")
@@ -1244,21 +1244,21 @@ errorhandler:
                                         End If
                                     End If
 
-                                Case 4
+                                Case GEARRACK
                                     If GetAttrValueBool(fileCollection(j), "pinion") = False Then
                                         If GetAttrValueBool(fileCollection(j), "standard") Then
                                             GetStandardTemplateFile = GetAttrValue(fileCollection(j), "filename")
                                             Exit Function
                                         End If
                                     End If
-                                Case 5
+                                Case GEARRACKPINION
                                     If GetAttrValueBool(fileCollection(j), "pinion") Then
                                         If GetAttrValueBool(fileCollection(j), "standard") Then
                                             GetStandardTemplateFile = GetAttrValue(fileCollection(j), "filename")
                                             Exit Function
                                         End If
                                     End If
-                                Case 8
+                                Case PLANETARYGEARTRAIN
                                     If Not fileCollection(j).Attributes.GetNamedItem("gearID") Is Nothing Then
                                         If GetAttrValuedbl(fileCollection(j), "gearID") = gear.gearID Then
                                             If GetAttrValueBool(fileCollection(j), "standard") Then
@@ -1292,25 +1292,25 @@ errorhandler:
         Dim theReturn As New ArrayList
 
         Select Case type
-            Case 2
+            Case BEVELGEARS
                 If bevelgear.modulName = "SpiralBevelGearApplet" Then
                     typeCollection = objINIXML.GetElementsByTagName("spiralbevelgear")
                 Else
                     typeCollection = objINIXML.GetElementsByTagName("bevelgear")
                 End If
-            Case 4, 5
+            Case GEARRACK, GEARRACKPINION
                 typeCollection = objINIXML.GetElementsByTagName("gearrack")
-            Case 0
+            Case GEARS
                 typeCollection = objINIXML.GetElementsByTagName("gear")
-            Case 6
+            Case GEARTRAIN
                 typeCollection = objINIXML.GetElementsByTagName("geartrain")
-            Case 7
+            Case HIRTHCONNECTION
                 typeCollection = objINIXML.GetElementsByTagName("hirth")
-            Case 8
+            Case PLANETARYGEARTRAIN
                 typeCollection = objINIXML.GetElementsByTagName("planetarygeartrain")
-            Case 3
+            Case SINGLEGEAR
                 typeCollection = objINIXML.GetElementsByTagName("singlegear")
-            Case 1
+            Case ZAHNWELLEN
                 typeCollection = objINIXML.GetElementsByTagName("involutesplines")
             Case Else
                 typeCollection = Nothing
@@ -1325,21 +1325,21 @@ errorhandler:
                         For j = 0 To fileCollection.Count - 1
                             addToList = False
                             Select Case type
-                                Case 2
+                                Case BEVELGEARS
                                     If bevelgear.isRitzel = True And GetAttrValuedbl(fileCollection(j), "bevelgearID") = 0 Then
                                         addToList = True
                                     ElseIf bevelgear.isRitzel = False And GetAttrValuedbl(fileCollection(j), "bevelgearID") = 1 Then
                                         addToList = True
                                     End If
-                                Case 4
+                                Case GEARRACK
                                     If GetAttrValueBool(fileCollection(j), "pinion") = False Then
                                         addToList = True
                                     End If
-                                Case 5
+                                Case GEARRACKPINION
                                     If GetAttrValueBool(fileCollection(j), "pinion") Then
                                         addToList = True
                                     End If
-                                Case 8
+                                Case PLANETARYGEARTRAIN
                                     If Not fileCollection(j).Attributes.GetNamedItem("gearID") Is Nothing Then
                                         If GetAttrValuedbl(fileCollection(j), "gearID") = gear.gearID Then
                                             addToList = True
