@@ -23,10 +23,10 @@ Partial Public Class SWSKAddin
                     ' passes 2 and mnuprodatRad4 passes 3. The view commands RadAnsicht1 to 4 pass
                     ' 0 to 3.
                     If data.PartDataFile("PlanetaryGearTrain", 2, SW.LoaddataCAD("PlanetaryGearTrain", 0, False, True, "")) Then
-                        ' Property code 8 is for PlanetaryGearTrain, 6 for GearTrain3 and
-                        ' GearTrain4, and 0 for GearPair. The view-based commands use the same
-                        ' codes, so change them together.
-                        SW.SetProdProperty(8)
+                        ' Property code PLANETARYGEARTRAIN is for PlanetaryGearTrain, GEARTRAIN for
+                        ' GearTrain3 and GearTrain4, and GEARS for GearPair. The view-based
+                        ' commands use the same codes, so change them together.
+                        SW.SetProdProperty(PLANETARYGEARTRAIN)
                     Else
                         ' readErrorText is shown when PartDataFile returns False. SetProdProperty
                         ' runs only after a successful read.
@@ -43,7 +43,7 @@ Partial Public Class SWSKAddin
                 If XML.Checksum("GearTrain3") Then
                     gear = New ClGear
                     If data.PartDataFile("GearTrain3", 2, SW.LoaddataCAD("GearTrain3", 0, False, True, "")) Then
-                        SW.SetProdProperty(6)
+                        SW.SetProdProperty(GEARTRAIN)
                     Else
                         MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End If
@@ -56,7 +56,7 @@ Partial Public Class SWSKAddin
                 If XML.Checksum("GearTrain4") Then
                     gear = New ClGear
                     If data.PartDataFile("GearTrain4", 2, SW.LoaddataCAD("GearTrain4", 0, False, True, "")) Then
-                        SW.SetProdProperty(6)
+                        SW.SetProdProperty(GEARTRAIN)
                     Else
                         MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End If
@@ -77,7 +77,7 @@ Partial Public Class SWSKAddin
         If XML.Checksum("GearTrain4") Then
             gear = New ClGear
             If data.PartDataFile("GearTrain4", 3, SW.LoaddataCAD("GearTrain4", 0, False, True, "")) Then
-                SW.SetProdProperty(6)
+                SW.SetProdProperty(GEARTRAIN)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -90,11 +90,11 @@ Partial Public Class SWSKAddin
     Public Sub mnuprodatGearRackPinion() ' Dialogversion (XML)
         fileError = False
         ' The pinion and rack commands share the "GearRack" checksum. They differ only in index 0
-        ' or 1 and property code 5 or 4.
+        ' or 1 and property code GEARRACKPINION or GEARRACK.
         If XML.Checksum("GearRack") Then
             gear = New ClGear
             If data.PartDataFile("GearRack", 0, SW.LoaddataCAD("GearRack", 0, False, True, "")) Then
-                SW.SetProdProperty(5)
+                SW.SetProdProperty(GEARRACKPINION)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -109,7 +109,7 @@ Partial Public Class SWSKAddin
         If XML.Checksum("GearRack") Then
             gear = New ClGear
             If data.PartDataFile("GearRack", 1, SW.LoaddataCAD("GearRack", 0, False, True, "")) Then
-                SW.SetProdProperty(4)
+                SW.SetProdProperty(GEARRACK)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -124,10 +124,10 @@ Partial Public Class SWSKAddin
         fileError = False
         If XML.Checksum("BevelGearPair") Then
             ' Bevel data go into bevelgear rather than gear. Both bevel commands use property code
-            ' 2 and differ only in index.
+            ' BEVELGEARS and differ only in index.
             bevelgear = New ClBevelgear
             If data.PartDataFile("BevelGearPair", 0, SW.LoaddataCAD("BevelGearPair", 0, False, True, "")) Then
-                SW.SetProdProperty(2)
+                SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -144,7 +144,7 @@ Partial Public Class SWSKAddin
         If XML.Checksum("BevelGearPair") Then
             bevelgear = New ClBevelgear
             If data.PartDataFile("BevelGearPair", 1, SW.LoaddataCAD("BevelGearPair", 0, False, True, "")) Then
-                SW.SetProdProperty(2)
+                SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -160,9 +160,10 @@ Partial Public Class SWSKAddin
         fileError = False
         If XML.Checksum("Zahnwelle") Then
             gear = New ClGear
-            ' Both Zahnwelle commands use property code 1 and differ only in index 0 or 1.
+            ' Both Zahnwelle commands use property code ZAHNWELLEN and differ only in index 0
+            ' or 1.
             If data.PartDataFile("Zahnwelle", 0, SW.LoaddataCAD("Zahnwelle", 0, False, True, "")) Then
-                SW.SetProdProperty(1)
+                SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -178,7 +179,7 @@ Partial Public Class SWSKAddin
         If XML.Checksum("Zahnwelle") Then
             gear = New ClGear
             If data.PartDataFile("Zahnwelle", 1, SW.LoaddataCAD("Zahnwelle", 0, False, True, "")) Then
-                SW.SetProdProperty(1)
+                SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -192,11 +193,11 @@ Partial Public Class SWSKAddin
     Public Sub mnuprodatHirth1() ' Dialogversion (XML)
         fileError = False
         If XML.Checksum("Hirth") Then
-            ' Hirth data go into hirth. Both Hirth commands use property code 7 and differ only in
-            ' index 0 or 1.
+            ' Hirth data go into hirth. Both Hirth commands use property code HIRTHCONNECTION and
+            ' differ only in index 0 or 1.
             hirth = New ClHirth
             If data.PartDataFile("Hirth", 0, SW.LoaddataCAD("Hirth", 0, False, True, "")) Then
-                SW.SetProdProperty(7)
+                SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -211,7 +212,7 @@ Partial Public Class SWSKAddin
         If XML.Checksum("Hirth") Then
             hirth = New ClHirth
             If data.PartDataFile("Hirth", 1, SW.LoaddataCAD("Hirth", 0, False, True, "")) Then
-                SW.SetProdProperty(7)
+                SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -233,10 +234,10 @@ Partial Public Class SWSKAddin
         If s = "BREAK" Or s = "NOVIEWSELECTED" Then
 
         Else
-            ' External and internal gear share property code 3 and are told apart only by index 0
-            ' or 1.
+            ' External and internal gear share property code SINGLEGEAR and are told apart only by
+            ' index 0 or 1.
             If data.PartDataFile("ExternalGear", 0, s) Then
-                SW.SetProdProperty(3)
+                SW.SetProdProperty(SINGLEGEAR)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -251,7 +252,7 @@ Partial Public Class SWSKAddin
 
         Else
             If data.PartDataFile("InternalGear", 1, s) Then
-                SW.SetProdProperty(3)
+                SW.SetProdProperty(SINGLEGEAR)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -277,7 +278,7 @@ Partial Public Class SWSKAddin
 
                     Else
                         If data.PartDataFile("GearTrain4", 0, s) Then
-                            SW.SetProdProperty(6)
+                            SW.SetProdProperty(GEARTRAIN)
                         Else
                             MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                         End If
@@ -289,7 +290,7 @@ Partial Public Class SWSKAddin
 
                     Else
                         If data.PartDataFile("GearTrain3", 0, s) Then
-                            SW.SetProdProperty(6)
+                            SW.SetProdProperty(GEARTRAIN)
                         Else
                             MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                         End If
@@ -300,7 +301,7 @@ Partial Public Class SWSKAddin
 
                 Else
                     If data.PartDataFile("PlanetaryGearTrain", 0, s) Then
-                        SW.SetProdProperty(8)
+                        SW.SetProdProperty(PLANETARYGEARTRAIN)
                     Else
                         MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End If
@@ -313,7 +314,7 @@ Partial Public Class SWSKAddin
 
             Else
                 If data.PartDataFile("GearPair", 0, s) Then
-                    SW.SetProdProperty(0)
+                    SW.SetProdProperty(GEARS)
                 Else
                     MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                 End If
@@ -337,7 +338,7 @@ Partial Public Class SWSKAddin
 
                     Else
                         If data.PartDataFile("GearTrain4", 1, s) Then
-                            SW.SetProdProperty(6)
+                            SW.SetProdProperty(GEARTRAIN)
                         Else
                             MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                         End If
@@ -347,7 +348,7 @@ Partial Public Class SWSKAddin
 
                     Else
                         If data.PartDataFile("GearTrain3", 1, s) Then
-                            SW.SetProdProperty(6)
+                            SW.SetProdProperty(GEARTRAIN)
                         Else
                             MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                         End If
@@ -358,7 +359,7 @@ Partial Public Class SWSKAddin
 
                 Else
                     If data.PartDataFile("PlanetaryGearTrain", 1, s) Then
-                        SW.SetProdProperty(8)
+                        SW.SetProdProperty(PLANETARYGEARTRAIN)
                     Else
                         MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End If
@@ -369,7 +370,7 @@ Partial Public Class SWSKAddin
 
             Else
                 If data.PartDataFile("GearPair", 1, s) Then
-                    SW.SetProdProperty(0)
+                    SW.SetProdProperty(GEARS)
                 Else
                     MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                 End If
@@ -391,7 +392,7 @@ Partial Public Class SWSKAddin
 
                 Else
                     If data.PartDataFile("GearTrain4", 2, s) Then
-                        SW.SetProdProperty(6)
+                        SW.SetProdProperty(GEARTRAIN)
                     Else
                         MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End If
@@ -401,7 +402,7 @@ Partial Public Class SWSKAddin
 
                 Else
                     If data.PartDataFile("GearTrain3", 2, s) Then
-                        SW.SetProdProperty(6)
+                        SW.SetProdProperty(GEARTRAIN)
                     Else
                         MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End If
@@ -412,7 +413,7 @@ Partial Public Class SWSKAddin
 
             Else
                 If data.PartDataFile("PlanetaryGearTrain", 2, s) Then
-                    SW.SetProdProperty(8)
+                    SW.SetProdProperty(PLANETARYGEARTRAIN)
                 Else
                     MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
                 End If
@@ -429,7 +430,7 @@ Partial Public Class SWSKAddin
 
         Else
             If data.PartDataFile("GearTrain4", 3, s) Then
-                SW.SetProdProperty(6)
+                SW.SetProdProperty(GEARTRAIN)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
@@ -445,7 +446,7 @@ Partial Public Class SWSKAddin
 
         Else
             If data.PartDataFile("GearRack", 0, s) Then
-                SW.SetProdProperty(5)
+                SW.SetProdProperty(GEARRACKPINION)
             Else
                 MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If

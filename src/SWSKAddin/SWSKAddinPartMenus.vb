@@ -251,8 +251,8 @@ Partial Public Class SWSKAddin
             ' the fixed "---" that the part menus pass. If it fails, PartDataFile still runs with
             ' whatever it returned.
             If data.PartDataFile("ExternalGear", 0, SW.LoaddataCAD("ExternalGear", 0, False, True, "")) = True Then
-                ' External and internal gear both write property set 3.
-                SW.SetProdProperty(3)
+                ' External and internal gear both write property set SINGLEGEAR.
+                SW.SetProdProperty(SINGLEGEAR)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -271,7 +271,7 @@ Partial Public Class SWSKAddin
         If XML.Checksum("InternalGear") = True Then
             gear = New ClGear
             If data.PartDataFile("InternalGear", 1, SW.LoaddataCAD("InternalGear", 0, False, True, "")) = True Then
-                SW.SetProdProperty(3)
+                SW.SetProdProperty(SINGLEGEAR)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -297,7 +297,7 @@ Partial Public Class SWSKAddin
                 ' LoaddataCAD always receives index 0 in these menus, while PartDataFile gets the
                 ' menu's own index.
                 If data.PartDataFile("GearPair", 0, SW.LoaddataCAD("GearPair", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(0)
+                    SW.SetProdProperty(GEARS)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -310,7 +310,7 @@ Partial Public Class SWSKAddin
             If XML.Checksum("PlanetaryGearTrain") = True Then
                 gear = New ClGear
                 If data.PartDataFile("PlanetaryGearTrain", 0, SW.LoaddataCAD("PlanetaryGearTrain", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(8)
+                    SW.SetProdProperty(PLANETARYGEARTRAIN)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -323,9 +323,9 @@ Partial Public Class SWSKAddin
             If XML.Checksum("GearTrain3") = True Then
                 gear = New ClGear
                 If data.PartDataFile("GearTrain3", 0, SW.LoaddataCAD("GearTrain3", 0, False, True, "")) = True Then
-                    ' GearTrain3 and GearTrain4 share property set 6. A gear pair writes set 0 and
-                    ' a planetary train writes set 8.
-                    SW.SetProdProperty(6)
+                    ' GearTrain3 and GearTrain4 share property set GEARTRAIN. A gear pair writes set
+                    ' GEARS and a planetary train writes set PLANETARYGEARTRAIN.
+                    SW.SetProdProperty(GEARTRAIN)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -338,7 +338,7 @@ Partial Public Class SWSKAddin
             If XML.Checksum("GearTrain4") = True Then
                 gear = New ClGear
                 If data.PartDataFile("GearTrain4", 0, SW.LoaddataCAD("GearTrain4", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(6)
+                    SW.SetProdProperty(GEARTRAIN)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -368,7 +368,7 @@ Partial Public Class SWSKAddin
             If XML.Checksum("Gear") = True Then
                 gear = New ClGear
                 If data.PartDataFile("GearPair", 1, SW.LoaddataCAD("GearPair", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(0)
+                    SW.SetProdProperty(GEARS)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -381,7 +381,7 @@ Partial Public Class SWSKAddin
             If XML.Checksum("PlanetaryGearTrain") = True Then
                 gear = New ClGear
                 If data.PartDataFile("PlanetaryGearTrain", 1, SW.LoaddataCAD("PlanetaryGearTrain", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(8)
+                    SW.SetProdProperty(PLANETARYGEARTRAIN)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -394,7 +394,7 @@ Partial Public Class SWSKAddin
             If XML.Checksum("GearTrain3") = True Then
                 gear = New ClGear
                 If data.PartDataFile("GearTrain3", 1, SW.LoaddataCAD("GearTrain3", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(6)
+                    SW.SetProdProperty(GEARTRAIN)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If
@@ -407,7 +407,7 @@ Partial Public Class SWSKAddin
             If XML.Checksum("GearTrain4") = True Then
                 gear = New ClGear
                 If data.PartDataFile("GearTrain4", 1, SW.LoaddataCAD("GearTrain4", 0, False, True, "")) = True Then
-                    SW.SetProdProperty(6)
+                    SW.SetProdProperty(GEARTRAIN)
                 Else
                     MsgBox(readErrorText, , msgboxHeadline)
                 End If

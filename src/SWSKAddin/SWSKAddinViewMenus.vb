@@ -7,7 +7,7 @@ Partial Public Class SWSKAddin
     Implements SolidWorks.Interop.swpublished.SwAddin
 
     ''' <summary>
-    ''' This loads with index 0 but reads the part data file with index 1. It passes 4 to
+    ''' This loads with index 0 but reads the part data file with index 1. It passes GEARRACK to
     ''' SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatGearRackAnsicht()
@@ -29,7 +29,7 @@ Partial Public Class SWSKAddin
             partname = "GearRack"
             int = 1
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(4)
+                SW.SetProdProperty(GEARRACK)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -37,8 +37,8 @@ Partial Public Class SWSKAddin
     End Sub
 
     ''' <summary>
-    ''' Ansicht1 and Ansicht2 differ only in the index given to PartDataFile, 0 or 1. Both pass 2 to
-    ''' SetProdProperty.
+    ''' Ansicht1 and Ansicht2 differ only in the index given to PartDataFile, 0 or 1. Both pass
+    ''' BEVELGEARS to SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatKegelradAnsicht1()
         Dim returnValue As String
@@ -56,7 +56,7 @@ Partial Public Class SWSKAddin
             partname = "BevelGearPair"
             int = 0
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(2)
+                SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -79,7 +79,7 @@ Partial Public Class SWSKAddin
             partname = "BevelGearPair"
             int = 1
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(2)
+                SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -87,7 +87,8 @@ Partial Public Class SWSKAddin
     End Sub
 
     ''' <summary>
-    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass 1 to SetProdProperty.
+    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass ZAHNWELLEN to
+    ''' SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatZahnwelleAnsicht1()
         Dim returnValue As String
@@ -105,7 +106,7 @@ Partial Public Class SWSKAddin
             partname = "Zahnwelle"
             int = 0
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(1)
+                SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -128,7 +129,7 @@ Partial Public Class SWSKAddin
             partname = "Zahnwelle"
             int = 1
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(1)
+                SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -136,7 +137,8 @@ Partial Public Class SWSKAddin
     End Sub
 
     ''' <summary>
-    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass 7 to SetProdProperty.
+    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass HIRTHCONNECTION
+    ''' to SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatHirthAnsicht1()
         Dim returnValue As String
@@ -154,7 +156,7 @@ Partial Public Class SWSKAddin
             partname = "Hirth"
             int = 0
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(7)
+                SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -177,7 +179,7 @@ Partial Public Class SWSKAddin
             partname = "Hirth"
             int = 1
             If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(7)
+                SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
