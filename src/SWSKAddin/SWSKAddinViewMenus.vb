@@ -12,23 +12,15 @@ Partial Public Class SWSKAddin
     ''' </summary>
     Public Sub mnuprodatGearRackAnsicht()
         Dim returnValue As String
-        Dim partname As String = "GearRack"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         ' "BREAK" and "NOVIEWSELECTED" end the handler without a message. Any other result goes on
         ' to PartDataFile as its third argument.
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("GearRack", 0, True, True, "")
         gear = New ClGear
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            ' Both values are assigned again here, so PartDataFile gets these fixed values
-            ' whatever LoaddataCAD did with the arguments it was given.
-            partname = "GearRack"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("GearRack", 1, returnValue) = True Then
                 SW.SetProdProperty(GEARRACK)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
@@ -42,20 +34,14 @@ Partial Public Class SWSKAddin
     ''' </summary>
     Public Sub mnuprodatKegelradAnsicht1()
         Dim returnValue As String
-        Dim partname As String = "BevelGearPair"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         bevelgear = New ClBevelgear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("BevelGearPair", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "BevelGearPair"
-            int = 0
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("BevelGearPair", 0, returnValue) = True Then
                 SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
@@ -65,20 +51,14 @@ Partial Public Class SWSKAddin
 
     Public Sub mnuprodatKegelradAnsicht2()
         Dim returnValue As String
-        Dim partname As String = "BevelGearPair"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         bevelgear = New ClBevelgear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("BevelGearPair", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "BevelGearPair"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("BevelGearPair", 1, returnValue) = True Then
                 SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
@@ -92,20 +72,14 @@ Partial Public Class SWSKAddin
     ''' </summary>
     Public Sub mnuprodatZahnwelleAnsicht1()
         Dim returnValue As String
-        Dim partname As String = "Zahnwelle"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         gear = New ClGear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Zahnwelle", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Zahnwelle"
-            int = 0
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("Zahnwelle", 0, returnValue) = True Then
                 SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
@@ -115,20 +89,14 @@ Partial Public Class SWSKAddin
 
     Public Sub mnuprodatZahnwelleAnsicht2()
         Dim returnValue As String
-        Dim partname As String = "Zahnwelle"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         gear = New ClGear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Zahnwelle", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Zahnwelle"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("Zahnwelle", 1, returnValue) = True Then
                 SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
@@ -142,20 +110,14 @@ Partial Public Class SWSKAddin
     ''' </summary>
     Public Sub mnuprodatHirthAnsicht1()
         Dim returnValue As String
-        Dim partname As String = "Hirth"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         hirth = New ClHirth
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Hirth", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Hirth"
-            int = 0
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("Hirth", 0, returnValue) = True Then
                 SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
@@ -165,20 +127,14 @@ Partial Public Class SWSKAddin
 
     Public Sub mnuprodatHirthAnsicht2()
         Dim returnValue As String
-        Dim partname As String = "Hirth"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         hirth = New ClHirth
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Hirth", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Hirth"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
+            If PartDataFile("Hirth", 1, returnValue) = True Then
                 SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
