@@ -21,7 +21,7 @@ Partial Public Class SWSKAddin
     ''' </summary>
     Private Sub InitJava()
 
-        Dim ini_JevaHome As String = Nothing
+        Dim ini_JavaHome As String = Nothing
 
         ' Starts as not loaded, so that the first source is always tried.
         isJavaRuntimeLoaded = False
@@ -35,11 +35,11 @@ Partial Public Class SWSKAddin
             If currentVersion IsNot Nothing Then
                 ' RuntimeLib already holds the full path to jvm.dll, so no bin\server suffix is
                 ' appended here, unlike the other sources.
-                ini_JevaHome = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JavaSoft\Java Runtime Environment\" & currentVersion, "RuntimeLib", Nothing)
+                ini_JavaHome = My.Computer.Registry.GetValue("HKEY_LOCAL_MACHINE\SOFTWARE\JavaSoft\Java Runtime Environment\" & currentVersion, "RuntimeLib", Nothing)
             End If
 
-            If ini_JevaHome IsNot Nothing Then
-                If LoadLibrary(ini_JevaHome) > 0 Then
+            If ini_JavaHome IsNot Nothing Then
+                If LoadLibrary(ini_JavaHome) > 0 Then
                     isJavaRuntimeLoaded = True
                 End If
             End If
@@ -52,17 +52,17 @@ Partial Public Class SWSKAddin
         'Eintrag JAVA_HOME
         Try
             If Not isJavaRuntimeLoaded Then
-                ini_JevaHome = Environment.GetEnvironmentVariable("JAVA_HOME")
-                If ini_JevaHome IsNot Nothing Then
+                ini_JavaHome = Environment.GetEnvironmentVariable("JAVA_HOME")
+                If ini_JavaHome IsNot Nothing Then
                     ' Appends the DLL path without doubling the separator. Example: C:\jdk\ and
                     ' C:\jdk both give C:\jdk\bin\server\jvm.dll.
-                    If ini_JevaHome.EndsWith("\") Then
-                        ini_JevaHome = ini_JevaHome & "bin\server\jvm.dll"
+                    If ini_JavaHome.EndsWith("\") Then
+                        ini_JavaHome = ini_JavaHome & "bin\server\jvm.dll"
                     Else
-                        ini_JevaHome = ini_JevaHome & "\bin\server\jvm.dll"
+                        ini_JavaHome = ini_JavaHome & "\bin\server\jvm.dll"
                     End If
 
-                    If LoadLibrary(ini_JevaHome) > 0 Then
+                    If LoadLibrary(ini_JavaHome) > 0 Then
                         isJavaRuntimeLoaded = True
                     End If
                 End If
@@ -141,7 +141,7 @@ Partial Public Class SWSKAddin
                     Try
                         ' Clears any path left by the JAVA_HOME step, so that only a javaHome
                         ' found in this file is loaded below.
-                        ini_JevaHome = Nothing
+                        ini_JavaHome = Nothing
 
                         Dim spl() As String = webReference2.Split("{")
                         For i As Integer = 0 To spl.Length - 1
@@ -152,31 +152,31 @@ Partial Public Class SWSKAddin
                                 Dim sp2 As String() = part.Split(",")
                                 For j As Integer = 0 To sp2.Length - 1
                                     If sp2(j).Replace(" ", "").Contains("javaHome") Then
-                                        ini_JevaHome = sp2(j).Substring(sp2(j).IndexOf(":") + 1).Replace("""", "").Trim
+                                        ini_JavaHome = sp2(j).Substring(sp2(j).IndexOf(":") + 1).Replace("""", "").Trim
                                     End If
                                 Next
                                 ' Within one fragment the last javaHome field wins. The first
                                 ' fragment that yields a value ends the search.
-                                If ini_JevaHome IsNot Nothing Then
+                                If ini_JavaHome IsNot Nothing Then
                                     Exit For
                                 End If
                             End If
                         Next
                     Catch ex As Exception
-                        MsgBox("Exception in InitJava read cacheJson. RuntimePfad: " & ini_JevaHome & ". Exception: " & ex.Message, MsgBoxStyle.OkOnly, msgboxHeadline)
+                        MsgBox("Exception in InitJava read cacheJson. RuntimePfad: " & ini_JavaHome & ". Exception: " & ex.Message, MsgBoxStyle.OkOnly, msgboxHeadline)
                     End Try
                 End If
 
-                If ini_JevaHome IsNot Nothing And System.IO.File.Exists(cacheJson_s) Then
-                    ini_JevaHome = ini_JevaHome.Replace("file:///", "").Replace("/", "\")
+                If ini_JavaHome IsNot Nothing And System.IO.File.Exists(cacheJson_s) Then
+                    ini_JavaHome = ini_JavaHome.Replace("file:///", "").Replace("/", "\")
 
-                    If ini_JevaHome.EndsWith("\") Then
-                        ini_JevaHome = ini_JevaHome & "bin\server\jvm.dll"
+                    If ini_JavaHome.EndsWith("\") Then
+                        ini_JavaHome = ini_JavaHome & "bin\server\jvm.dll"
                     Else
-                        ini_JevaHome = ini_JevaHome & "\bin\server\jvm.dll"
+                        ini_JavaHome = ini_JavaHome & "\bin\server\jvm.dll"
                     End If
 
-                    If LoadLibrary(ini_JevaHome) > 0 Then
+                    If LoadLibrary(ini_JavaHome) > 0 Then
                         isJavaRuntimeLoaded = True
                     End If
                 End If
@@ -196,23 +196,23 @@ Partial Public Class SWSKAddin
                 If nodes(0) IsNot Nothing Then
                     Dim node As XmlNode = nodes(0).Attributes.GetNamedItem("home_path")
                     If node IsNot Nothing Then
-                        ini_JevaHome = node.Value
+                        ini_JavaHome = node.Value
 
-                        If ini_JevaHome IsNot Nothing Then
+                        If ini_JavaHome IsNot Nothing Then
                             ' A blank home_path is treated as not set, so the final message
                             ' reports a missing runtime instead of a load error.
-                            If ini_JevaHome.Trim.Length > 0 Then
-                                If ini_JevaHome.EndsWith("\") Then
-                                    ini_JevaHome = ini_JevaHome & "bin\server\jvm.dll"
+                            If ini_JavaHome.Trim.Length > 0 Then
+                                If ini_JavaHome.EndsWith("\") Then
+                                    ini_JavaHome = ini_JavaHome & "bin\server\jvm.dll"
                                 Else
-                                    ini_JevaHome = ini_JevaHome & "\bin\server\jvm.dll"
+                                    ini_JavaHome = ini_JavaHome & "\bin\server\jvm.dll"
                                 End If
 
-                                If LoadLibrary(ini_JevaHome) > 0 Then
+                                If LoadLibrary(ini_JavaHome) > 0 Then
                                     isJavaRuntimeLoaded = True
                                 End If
                             Else
-                                ini_JevaHome = Nothing
+                                ini_JavaHome = Nothing
                             End If
                         End If
                     End If
@@ -226,10 +226,10 @@ Partial Public Class SWSKAddin
         If Not isJavaRuntimeLoaded And Not isJavaCheckDisabled Then
             ' Nothing here means no source supplied a path. Otherwise the message shows the last
             ' path that was tried.
-            If ini_JevaHome Is Nothing Then
+            If ini_JavaHome Is Nothing Then
                 MsgBox(lang.getText("err_keineJavaRuntime"), MsgBoxStyle.OkOnly, msgboxHeadline)
             Else
-                MsgBox((lang.getText("err_JavaRuntimeLoadError") & " " & ini_JevaHome), MsgBoxStyle.OkOnly, msgboxHeadline)
+                MsgBox((lang.getText("err_JavaRuntimeLoadError") & " " & ini_JavaHome), MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
             Exit Sub
         End If
