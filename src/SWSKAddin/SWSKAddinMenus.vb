@@ -110,7 +110,7 @@ Partial Public Class SWSKAddin
                     End If
                 End If
 
-                Dim processhildir_s As String = ""
+                Dim cacheDir_s As String = ""
                 If System.IO.File.Exists(deploymentPropDir_s) Then
                     Try
                         Dim props As New Properties
@@ -118,17 +118,17 @@ Partial Public Class SWSKAddin
                         props.Load(sreader)
                         ' Any failure while reading leaves the directory empty. Directory.Exists
                         ' then fails and the default Cache.json under the user profile is used.
-                        processhildir_s = If(props.GetProperty("ows.jvm.manager.cache.dir"), "").Replace("file\:/", "").Replace("\:", ":")
+                        cacheDir_s = If(props.GetProperty("ows.jvm.manager.cache.dir"), "").Replace("file\:/", "").Replace("\:", ":")
                         sreader.Close()
                     Catch ex3 As Exception
-                        processhildir_s = ""
+                        cacheDir_s = ""
                     End Try
                 End If
 
                 ' The default Cache.json location is used both when the cache directory is missing
                 ' and when it holds no Cache.json.
-                If System.IO.Directory.Exists(processhildir_s) Then
-                    cacheJson_s = processhildir_s & "\Cache.json"
+                If System.IO.Directory.Exists(cacheDir_s) Then
+                    cacheJson_s = cacheDir_s & "\Cache.json"
                     If Not System.IO.File.Exists(cacheJson_s) Then
                         cacheJson_s = System.Environment.GetFolderPath(System.Environment.SpecialFolder.UserProfile) & "\.cache\icedtea-web\jvm-cache\Cache.json"
                     End If
