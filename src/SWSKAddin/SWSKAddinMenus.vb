@@ -137,13 +137,13 @@ Partial Public Class SWSKAddin
                 End If
 
                 If System.IO.File.Exists(cacheJson_s) Then
-                    Dim webReference2 As String = My.Computer.FileSystem.ReadAllText(cacheJson_s)
+                    Dim cacheJsonText As String = My.Computer.FileSystem.ReadAllText(cacheJson_s)
                     Try
                         ' Clears any path left by the JAVA_HOME step, so that only a javaHome
                         ' found in this file is loaded below.
                         ini_JavaHome = Nothing
 
-                        Dim spl() As String = webReference2.Split("{")
+                        Dim spl() As String = cacheJsonText.Split("{")
                         For i As Integer = 0 To spl.Length - 1
                             Dim part As String = spl(i)
                             ' Spaces are removed only for this match. The field split below works
