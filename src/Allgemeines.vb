@@ -359,7 +359,6 @@ Module Allgemeines
     Public Sub OpenURL(ByRef adr As String, Optional ByRef check As Boolean = False)
         Dim hWnd As Integer
         Dim i As Short
-        Dim f As Double
         ' start als globale Variable
 
         On Error GoTo L0
@@ -382,8 +381,7 @@ Module Allgemeines
                 ' PostMessage returns without waiting, so the one-second pause gives the old
                 ' module window time to close before the new one opens.
                 PostMessage(eAWindow, WM_CLOSE, 0, 0)
-                f = 1.0
-                Pause(f)
+                Pause(1.0)
             Else
                 start = False
             End If
@@ -405,13 +403,11 @@ Module Allgemeines
                 ' Project Manager ist offen
                 hWnd = GetForegroundWindow()
                 SetForegroundWindow(ProjectMWindow)
-                f = 1.0
-                Pause(f)
+                Pause(1.0)
             End If
             ' open eassistant
             ShellExecute(hWnd, "open", adr, "", "", 1)
-            f = 1.0
-            Pause(f)
+            Pause(1.0)
         End If
 L0:
     End Sub
@@ -438,9 +434,7 @@ L0:
         End If
     End Function
     Public Function Pause(ByRef Pausenlänge As Double) As Object
-        Dim z As Object
         Dim aktZeit As Stopwatch
-        z = Nothing
         aktZeit = Stopwatch.StartNew()
         ' Pausenlänge is in seconds. DoEvents keeps the add-in's message loop running while
         ' waiting; the short sleep between keeps the wait from using a whole processor core.
@@ -448,7 +442,7 @@ L0:
             System.Windows.Forms.Application.DoEvents()
             System.Threading.Thread.Sleep(10)
         Loop
-        Pause = z
+        Pause = Nothing
     End Function
     Public Function Testdezimal(ByRef Zeichen As String) As String
         ' CHANGE COMMA TO POINT because String to Double and reverse conversion
