@@ -42,13 +42,10 @@ Module XML
 
 
         Dim nodeCollection As XmlNodeList
-        Dim strModulname As String
 
         nodeCollection = objINIXML.GetElementsByTagName("calculation")
 
-        strModulname = nodeCollection(0).Attributes.GetNamedItem(modulname).Value
-
-        GetInternalModulName = strModulname
+        GetInternalModulName = nodeCollection(0).Attributes.GetNamedItem(modulname).Value
     End Function
 
 
