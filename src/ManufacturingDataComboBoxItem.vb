@@ -18,8 +18,7 @@ Namespace SyroTec
         Public Overrides Function ToString() As String
             ' The displayed text is looked up anew on every call, so it follows the current
             ' language.
-            Dim localizedText As String = Allgemeines.lang.getText(langKey)
-            Return localizedText
+            Return Allgemeines.lang.getText(langKey)
         End Function
 
         Public Function GetFileName() As String
