@@ -6,12 +6,9 @@ Namespace SyroTec
         Private langKey As String
         Private filename As String
 
-        ''' <summary>
-        ''' The text argument is the file name and the tag argument is the language key.
-        ''' </summary>
-        Public Sub New(ByVal text As String, ByVal tag As Object)
-            Me.filename = text
-            Me.langKey = tag
+        Public Sub New(ByVal fileName As String, ByVal langKey As Object)
+            Me.filename = fileName
+            Me.langKey = langKey
         End Sub
 
         ' this method is overridden to display the text in the combo box
