@@ -155,7 +155,7 @@ Partial Public Class SWSKAddin
             If PartDataFile("Zahnwelle", 0, "---") Then
                 SW.Swgear()
             Else
-                MsgBox(readErrorText, 0, msgboxHeadline)
+                MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
         Else
             ' The licence message is skipped when fileError was set during the check, so only one
@@ -171,7 +171,7 @@ Partial Public Class SWSKAddin
             If PartDataFile("Zahnwelle", 1, "---") Then
                 SW.Swgear()
             Else
-                MsgBox(readErrorText, 0, msgboxHeadline)
+                MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
         Else
             If Not fileError Then MsgBox(lang.getText("txt_lizenz_ungueltig") & vbCrLf & lang.getText("txt_lizenz_support"), , msgboxHeadline)
