@@ -17,7 +17,7 @@ Module XML
         Dim callPath As String
         If user = "" Or password = "" Then
             'eAssistant Web-Plattform registrieren
-            If MsgBox(lang.getText("msg_data_eassistant1") & vbNewLine & lang.getText("msg_data_eassistant2") & vbNewLine & lang.getText("msg_data_eassistant3"), 36, lang.getText("msg_test_eassistant")) = MsgBoxResult.Yes Then
+            If MsgBox(lang.getText("msg_data_eassistant1") & vbNewLine & lang.getText("msg_data_eassistant2") & vbNewLine & lang.getText("msg_data_eassistant3"), MsgBoxStyle.YesNo Or MsgBoxStyle.Question, lang.getText("msg_test_eassistant")) = MsgBoxResult.Yes Then
                 earegistered = True
                 Call OpenURL(register, False)
                 earegistered = False
