@@ -6,20 +6,16 @@ Namespace SyroTec
         Private langKey As String
         Private filename As String
 
-        ''' <summary>
-        ''' The text argument is the file name and the tag argument is the language key.
-        ''' </summary>
-        Public Sub New(ByVal text As String, ByVal tag As Object)
-            Me.filename = text
-            Me.langKey = tag
+        Public Sub New(ByVal fileName As String, ByVal langKey As Object)
+            Me.filename = fileName
+            Me.langKey = langKey
         End Sub
 
         ' this method is overridden to display the text in the combo box
         Public Overrides Function ToString() As String
             ' The displayed text is looked up anew on every call, so it follows the current
             ' language.
-            Dim localizedText As String = Allgemeines.lang.getText(langKey)
-            Return localizedText
+            Return Allgemeines.lang.getText(langKey)
         End Function
 
         Public Function GetFileName() As String

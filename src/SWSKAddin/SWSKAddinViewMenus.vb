@@ -7,29 +7,21 @@ Partial Public Class SWSKAddin
     Implements SolidWorks.Interop.swpublished.SwAddin
 
     ''' <summary>
-    ''' This loads with index 0 but reads the part data file with index 1. It passes 4 to
+    ''' This loads with index 0 but reads the part data file with index 1. It passes GEARRACK to
     ''' SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatGearRackAnsicht()
         Dim returnValue As String
-        Dim partname As String = "GearRack"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         ' "BREAK" and "NOVIEWSELECTED" end the handler without a message. Any other result goes on
         ' to PartDataFile as its third argument.
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("GearRack", 0, True, True, "")
         gear = New ClGear
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            ' Both values are assigned again here, so PartDataFile gets these fixed values
-            ' whatever LoaddataCAD did with the arguments it was given.
-            partname = "GearRack"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(4)
+            If PartDataFile("GearRack", 1, returnValue) = True Then
+                SW.SetProdProperty(GEARRACK)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -37,26 +29,20 @@ Partial Public Class SWSKAddin
     End Sub
 
     ''' <summary>
-    ''' Ansicht1 and Ansicht2 differ only in the index given to PartDataFile, 0 or 1. Both pass 2 to
-    ''' SetProdProperty.
+    ''' Ansicht1 and Ansicht2 differ only in the index given to PartDataFile, 0 or 1. Both pass
+    ''' BEVELGEARS to SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatKegelradAnsicht1()
         Dim returnValue As String
-        Dim partname As String = "BevelGearPair"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         bevelgear = New ClBevelgear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("BevelGearPair", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "BevelGearPair"
-            int = 0
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(2)
+            If PartDataFile("BevelGearPair", 0, returnValue) = True Then
+                SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -65,21 +51,15 @@ Partial Public Class SWSKAddin
 
     Public Sub mnuprodatKegelradAnsicht2()
         Dim returnValue As String
-        Dim partname As String = "BevelGearPair"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         bevelgear = New ClBevelgear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("BevelGearPair", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "BevelGearPair"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(2)
+            If PartDataFile("BevelGearPair", 1, returnValue) = True Then
+                SW.SetProdProperty(BEVELGEARS)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -87,25 +67,20 @@ Partial Public Class SWSKAddin
     End Sub
 
     ''' <summary>
-    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass 1 to SetProdProperty.
+    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass ZAHNWELLEN to
+    ''' SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatZahnwelleAnsicht1()
         Dim returnValue As String
-        Dim partname As String = "Zahnwelle"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         gear = New ClGear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Zahnwelle", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Zahnwelle"
-            int = 0
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(1)
+            If PartDataFile("Zahnwelle", 0, returnValue) = True Then
+                SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -114,21 +89,15 @@ Partial Public Class SWSKAddin
 
     Public Sub mnuprodatZahnwelleAnsicht2()
         Dim returnValue As String
-        Dim partname As String = "Zahnwelle"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         gear = New ClGear
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Zahnwelle", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Zahnwelle"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(1)
+            If PartDataFile("Zahnwelle", 1, returnValue) = True Then
+                SW.SetProdProperty(ZAHNWELLEN)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -136,25 +105,20 @@ Partial Public Class SWSKAddin
     End Sub
 
     ''' <summary>
-    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass 7 to SetProdProperty.
+    ''' Ansicht1 and Ansicht2 differ only in the PartDataFile index. Both pass HIRTHCONNECTION
+    ''' to SetProdProperty.
     ''' </summary>
     Public Sub mnuprodatHirthAnsicht1()
         Dim returnValue As String
-        Dim partname As String = "Hirth"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         hirth = New ClHirth
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Hirth", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Hirth"
-            int = 0
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(7)
+            If PartDataFile("Hirth", 0, returnValue) = True Then
+                SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -163,21 +127,15 @@ Partial Public Class SWSKAddin
 
     Public Sub mnuprodatHirthAnsicht2()
         Dim returnValue As String
-        Dim partname As String = "Hirth"
-        Dim int As Short = 0
-        Dim add As Boolean = True
-        Dim dataComplete As Boolean = True
 
         hirth = New ClHirth
-        returnValue = SW.LoaddataCAD(partname, int, add, dataComplete, "")
+        returnValue = SW.LoaddataCAD("Hirth", 0, True, True, "")
 
         If returnValue = "BREAK" Or returnValue = "NOVIEWSELECTED" Then
             'Nothing
         Else
-            partname = "Hirth"
-            int = 1
-            If PartDataFile(partname, int, returnValue) = True Then
-                SW.SetProdProperty(7)
+            If PartDataFile("Hirth", 1, returnValue) = True Then
+                SW.SetProdProperty(HIRTHCONNECTION)
             Else
                 MsgBox(readErrorText, , msgboxHeadline)
             End If
@@ -197,7 +155,7 @@ Partial Public Class SWSKAddin
             If PartDataFile("Zahnwelle", 0, "---") Then
                 SW.Swgear()
             Else
-                MsgBox(readErrorText, 0, msgboxHeadline)
+                MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
         Else
             ' The licence message is skipped when fileError was set during the check, so only one
@@ -213,7 +171,7 @@ Partial Public Class SWSKAddin
             If PartDataFile("Zahnwelle", 1, "---") Then
                 SW.Swgear()
             Else
-                MsgBox(readErrorText, 0, msgboxHeadline)
+                MsgBox(readErrorText, MsgBoxStyle.OkOnly, msgboxHeadline)
             End If
         Else
             If Not fileError Then MsgBox(lang.getText("txt_lizenz_ungueltig") & vbCrLf & lang.getText("txt_lizenz_support"), , msgboxHeadline)
