@@ -99,7 +99,7 @@ Partial Module SW
                     styleName = "Manufacturingdata.xml"
                 ElseIf typ = 7 Then 'Hirth
                     styleName = "ManufacturingdataHirth.xml"
-                ElseIf bevelgear.modulName = "SpiralBevelGearApplet" Then 'Kegelrad
+                ElseIf bevelgear.modulName = ClBevelgear.SPIRALMODULNAME Then 'Kegelrad
                     styleName = "ManufacturingdataSpiralBG.xml"
                 Else
                     styleName = "ManufacturingdataBG.xml"

@@ -1195,7 +1195,7 @@ errorhandler:
         Dim typeCollection As XmlNodeList
         Select Case type
             Case BEVELGEARS
-                If bevelgear.modulName = "SpiralBevelGearApplet" Then
+                If bevelgear.modulName = ClBevelgear.SPIRALMODULNAME Then
                     typeCollection = objINIXML.GetElementsByTagName("spiralbevelgear")
                 Else
                     typeCollection = objINIXML.GetElementsByTagName("bevelgear")
@@ -1290,7 +1290,7 @@ errorhandler:
 
         Select Case type
             Case BEVELGEARS
-                If bevelgear.modulName = "SpiralBevelGearApplet" Then
+                If bevelgear.modulName = ClBevelgear.SPIRALMODULNAME Then
                     typeCollection = objINIXML.GetElementsByTagName("spiralbevelgear")
                 Else
                     typeCollection = objINIXML.GetElementsByTagName("bevelgear")
