@@ -30,7 +30,7 @@ Partial Module SW
         Dim aint As Integer
         Dim rotation(2) As Integer
         Dim xToothCut As Double
-        Dim tiefslope As Double
+        Dim barRadius As Double
         Dim dista As Double
         Dim distj As Double
         Dim distb As Double
@@ -168,21 +168,21 @@ Partial Module SW
                 skman.InsertSketch(True)
                 ' This is a radius in metres; the API takes metres, so millimetre values are
                 ' divided by 1000 and diameters by 2000. Example: 30 + 2 gives 0.016 m.
-                tiefslope = (gear.d_a_Zahnstange + gear.hoeheAbflachung) / 2000
-                skman.CreateCircleByRadius(0, 0, 0, tiefslope)
+                barRadius = (gear.d_a_Zahnstange + gear.hoeheAbflachung) / 2000
+                skman.CreateCircleByRadius(0, 0, 0, barRadius)
                 Part.FeatureManager.FeatureExtrusion2(True, False, False, 0, 0, gear.laengeZahnstange / 1000, 0.0, False, False, False,
                                                       False, 0.0, 0.0, False, False, False, False, True, False, True, 0, 0.0, False)
                 If gear.hoeheAbflachung > 0 Then
                     Part.ClearSelection2(True)
                     Modext.SelectByID2(planename1, "PLANE", 0, 0, 0, False, aint, Callout, 0)
                     skman.InsertSketch(True)
-                    skman.CreateLine(0, tiefslope - (gear.hoeheAbflachung / 1000), 0, gear.laengeZahnstange / 1000, tiefslope - (gear.hoeheAbflachung / 1000), 0)
-                    skman.CreateLine(gear.laengeZahnstange / 1000, tiefslope - (gear.hoeheAbflachung / 1000), 0, gear.laengeZahnstange / 1000, tiefslope, 0)
-                    skman.CreateLine(gear.laengeZahnstange / 1000, tiefslope, 0, 0, tiefslope, 0)
-                    skman.CreateLine(0, tiefslope, 0, 0, tiefslope - (gear.hoeheAbflachung / 1000), 0)
-                    ' Cutting tiefslope to both sides of the plane removes the strip from y =
-                    ' tiefslope - hoeheAbflachung up to y = tiefslope across the full bar.
-                    Part.FeatureManager.FeatureCut4(False, False, False, 0, 0, tiefslope, tiefslope, False, False, False, False, 0, 0, False, False, False, False, False, _
+                    skman.CreateLine(0, barRadius - (gear.hoeheAbflachung / 1000), 0, gear.laengeZahnstange / 1000, barRadius - (gear.hoeheAbflachung / 1000), 0)
+                    skman.CreateLine(gear.laengeZahnstange / 1000, barRadius - (gear.hoeheAbflachung / 1000), 0, gear.laengeZahnstange / 1000, barRadius, 0)
+                    skman.CreateLine(gear.laengeZahnstange / 1000, barRadius, 0, 0, barRadius, 0)
+                    skman.CreateLine(0, barRadius, 0, 0, barRadius - (gear.hoeheAbflachung / 1000), 0)
+                    ' Cutting barRadius to both sides of the plane removes the strip from y =
+                    ' barRadius - hoeheAbflachung up to y = barRadius across the full bar.
+                    Part.FeatureManager.FeatureCut4(False, False, False, 0, 0, barRadius, barRadius, False, False, False, False, 0, 0, False, False, False, False, False, _
                         False, True, False, True, True, 0, 0, False, False)
 
                 End If
@@ -207,7 +207,7 @@ Partial Module SW
                 ' The round bar is centred on the sketch origin, so its radius is removed from the
                 ' profile offset. Example: d_a = 50 and d_a_Zahnstange = 30 give distb = 0.055 m,
                 ' and a radius of 0.016 m leaves 0.039 m.
-                distb = distb - tiefslope
+                distb = distb - barRadius
 
             End If
 
@@ -218,7 +218,7 @@ Partial Module SW
                 If gear.radiusOrHoehe = True Then
                     ' The round bar is cut by its radius to both sides, so the gap goes through
                     ' the full diameter. The flat bar is cut blind to the width b.
-                    Part.FeatureManager.FeatureCut3(False, False, False, 0, 0, tiefslope, tiefslope, False, False, False, False, 0, 0, False, False, False, False, False,
+                    Part.FeatureManager.FeatureCut3(False, False, False, 0, 0, barRadius, barRadius, False, False, False, False, 0, 0, False, False, False, False, False,
                     False, True, False, True, True, 0, 0, False)
                 Else
                     Part.FeatureManager.FeatureCut3(True, False, False, 0, 0, gear.b / 1000, 0.0, False, False, False, False, 0.0, 0.0, False, False, False, False, False,
@@ -237,14 +237,14 @@ Partial Module SW
                 skman.InsertSketch(True)
                 Modext.SelectByID2(planename2, "PLANE", 0, 0, 0, False, aint, Callout, 0)
                 If gear.radiusOrHoehe = True Then
-                    ' The helper plane offset reuses tiefslope. Example, flat bar: d_a_Zahnstange
+                    ' The helper plane offset reuses barRadius. Example, flat bar: d_a_Zahnstange
                     ' = 30, d = 48 and d_a = 50 give 0.030 - 0.001 = 0.029 m.
-                    tiefslope = ((gear.d_a_Zahnstange - gear.hoeheAbflachung) / 2000) - (Math.Abs(gear.d - gear.d_a) / 2000)
+                    barRadius = ((gear.d_a_Zahnstange - gear.hoeheAbflachung) / 2000) - (Math.Abs(gear.d - gear.d_a) / 2000)
                 Else
-                    tiefslope = (gear.d_a_Zahnstange / 1000) - (Math.Abs(gear.d - gear.d_a) / 2000)
+                    barRadius = (gear.d_a_Zahnstange / 1000) - (Math.Abs(gear.d - gear.d_a) / 2000)
                 End If
 
-                RefPlane = Part.FeatureManager.InsertRefPlane(swRefPlaneReferenceConstraints_e.swRefPlaneReferenceConstraint_Distance, tiefslope, 0, 0.0, 0, 0.0)
+                RefPlane = Part.FeatureManager.InsertRefPlane(swRefPlaneReferenceConstraints_e.swRefPlaneReferenceConstraint_Distance, barRadius, 0, 0.0, 0, 0.0)
 
                 Modext.SelectByID2(RefPlane.name, "PLANE", 0, 0, 0, False, aint, Callout, 0)
                 skman.InsertSketch(True)
