@@ -18,7 +18,7 @@ Partial Module SW
         Dim dropref As Object = Nothing
         Dim openpart As Object = Nothing
         Dim feat(0) As Object
-        Dim swComp As SldWorks.Feature = Nothing
+        Dim swFeature As SldWorks.Feature = Nothing
         Dim Att As SldWorks.Attribute = Nothing
         Dim attrdef As SldWorks.AttributeDef = Nothing
         Dim alteattrdef As SldWorks.AttributeDef
@@ -134,7 +134,7 @@ Partial Module SW
                 Else
 
                     If swModel.GetFeatureCount > 0 And Bodies Is Nothing = False Then
-                        swComp = swModel.FirstFeature
+                        swFeature = swModel.FirstFeature
                         ' Two definitions share the name "GWJeA": one has only the data parameter,
                         ' the other also has an ID parameter. Both are tried on every feature, so
                         ' data stored with either layout is found.
@@ -151,7 +151,7 @@ Partial Module SW
                             ' an entity. This clears the user's selection, which myfeature still
                             ' holds.
                             swModel.ClearSelection2(True)
-                            swComp.Select2(True, 1)
+                            swFeature.Select2(True, 1)
 
                             aEntity = swSelMgr.GetSelectedObject5(1)
                             If aEntity Is Nothing = False Then
@@ -180,8 +180,8 @@ Partial Module SW
                                 End If
                             End If
 
-                            swComp = swComp.GetNextFeature
-                        Loop Until swComp Is Nothing
+                            swFeature = swFeature.GetNextFeature
+                        Loop Until swFeature Is Nothing
 
                         swModel.ClearSelection2(True)
 
@@ -431,9 +431,9 @@ Partial Module SW
             ReleaseComObject(myfeature)
             myfeature = Nothing
         End If
-        If swComp Is Nothing = False Then
-            ReleaseComObject(swComp)
-            swComp = Nothing
+        If swFeature Is Nothing = False Then
+            ReleaseComObject(swFeature)
+            swFeature = Nothing
         End If
         If Att Is Nothing = False Then
             ReleaseComObject(Att)
